@@ -1,0 +1,89 @@
+Imports System.Drawing
+Imports System.ComponentModel
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' ThemeListBox の概要の説明です。
+''' </summary>
+<ToolboxBitmap(GetType(ThemeListBox), "ThemeListBox.bmp")> _
+Public Class ThemeListBox
+    Inherits System.Windows.Forms.ListBox
+    Implements IThemeControl
+
+#Region "フィールド部分"
+#Region "Win32API"
+    <DllImport("user32.dll")> _
+    Private Shared Function GetWindowDC(ByVal hWnd As IntPtr) As IntPtr
+    End Function
+#End Region
+    Private Const WM_NCPAINT As Integer = &H85
+    Private WithEvents myThemePaint As New ThemeControlPaint
+#End Region
+
+#Region "Winプロシージャー"
+    Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
+        MyBase.WndProc(m)
+
+        If myThemePaint.ThemeSupported Then
+            If m.Msg = WM_NCPAINT Then
+                Dim g As Graphics = Graphics.FromHdc(GetWindowDC(Me.Handle))
+                DrawListBoxFrame(g)
+            End If
+        End If
+    End Sub
+#End Region
+
+#Region "Editのフレームの描画"
+    Private Sub DrawListBoxFrame(ByVal g As Graphics)
+        Dim screen As New Bitmap(Me.Width, Me.Height)
+        Dim screenG As Graphics = Graphics.FromImage(screen)
+        Dim state As ThemeXP.UxThemeEDITTEXTStates
+
+        'テキストボックスの描画
+        '状態に応じた画像の選択
+        If Me.Enabled = False Then
+            state = ThemeXP.UxThemeEDITTEXTStates.ETS_DISABLED
+        Else
+            state = ThemeXP.UxThemeEDITTEXTStates.ETS_NORMAL
+        End If
+        'イメージとテキストの描画
+        myThemePaint.DrawThemeParts( _
+            ThemeControlPaint.ThemePartsClass.EditText, _
+            ThemeXP.UxThemeEDITTEXTParts.ETP_EDITTEXT, _
+            CInt(state), screenG, _
+            New System.Drawing.Rectangle(0, 0, Me.Width, Me.Height) _
+            )
+        Dim sizBars As New Size(2, 2)
+        Dim rgnMain As New Region(New Rectangle(0, 0, Me.Width, sizBars.Height))
+        rgnMain.Union(New Rectangle(0, Me.Height - sizBars.Height, Me.Width, sizBars.Height))
+        rgnMain.Union(New Rectangle(0, 0, sizBars.Width, Me.Height))
+        rgnMain.Union(New Rectangle(Me.Width - sizBars.Width, 0, sizBars.Width, Me.Height))
+        Dim rectScroll As New Rectangle(Me.Width - 19, 1, 19, Me.Height - 2)
+        rgnMain.Union(rectScroll)
+        g.Clip = rgnMain
+        g.DrawImage(screen, 0, 0, Me.Width, Me.Height)
+        g.Clip = New Region()
+    End Sub
+#End Region
+
+#Region "ClassicOveridesのオーバーライド"
+    ''' <summary>
+    ''' テーマ表示が無効な時も、クラシック表示を独自の描画で行うか？を設定します。値の取得も可能です。
+    ''' </summary>
+    ''' <value></value>
+    ''' <returns></returns>
+    ''' <remarks></remarks>
+    <Category("表示"), _
+     Description("テーマ表示が無効な時も、クラシック表示を独自の描画で行うか？を設定します。値の取得も可能です。"), _
+     DefaultValue(GetType(Boolean), "False")> _
+    Public Overloads Property ClassicOverrides() As Boolean Implements IThemeControl.ClassicOverrides
+        Get
+            Return False
+        End Get
+        Set(ByVal Value As Boolean)
+            Throw New System.ApplicationException("このコントロールは、クラシック表示の独自描画をサポートしません。")
+        End Set
+    End Property
+#End Region
+
+End Class
