@@ -22,6 +22,7 @@ Public Class ManuallyAutoComplete
         UseTab = 16
         UpDownKeyDropsList = 32
         RtlReading = 64
+        SuggestAppend = AutoSuggest Or AutoAppend
     End Enum
 
     Public Shared GUID_IAutoCompList = New System.Guid("{00BB2760-6A77-11D0-A535-00C04FD7D062}")
@@ -111,6 +112,8 @@ Public Class ManuallyAutoComplete
     ''' Settings changed after this call have no effect until Apply runs again.
     ''' </summary>
     Public Sub Apply(ByVal enable As Boolean)
+        ' Windows のシェルがない所（Mono 等）では COM のオートコンプリートを作れないので何もしない
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Sub
         Call setListSource
         ' This is Nothing only if no call so far has selected a source. In that case Apply
         ' does nothing.

@@ -52,7 +52,7 @@ Public Class ThemeTextBox
         End If
         'イメージとテキストの描画
         myThemePaint.DrawThemeParts( _
-            ThemeControlPaint.ThemePartsClass.EditText, _
+            ThemeControlPaint.ThemePartsClass.Edit, _
             ThemeXP.UxThemeEDITTEXTParts.ETP_EDITTEXT, _
             CInt(state), screenG, _
             New System.Drawing.Rectangle(0, 0, Me.Width, Me.Height) _

@@ -127,6 +127,8 @@ Namespace AutoComplete
 
         ' オートコンプリートを適用する
         Public Sub Apply(ByVal enable As Boolean)
+            ' Windows のシェルがない所（Mono 等）では COM のオートコンプリートを作れないので何もしない
+            If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Sub
 
             setListSource()
             ' setListSource leaves objListSource unchanged when no source is enabled. If none was
