@@ -89,7 +89,7 @@ Namespace Forms
         End Set
     End Property
 
-    Public Function ToColor(ByVal value As String) As System.Drawing.Color
+    Public Function ToColor(ByVal value As String) As System.Drawing.Color Implements IPropertyItem.ToColor
         Try
             Dim _color As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(value)
             Return _color
@@ -98,7 +98,7 @@ Namespace Forms
         End Try
     End Function
 
-    Public Function FromColor(ByVal value As System.Drawing.Color) As String
+    Public Function FromColor(ByVal value As System.Drawing.Color) As String Implements IPropertyItem.FromColor
         Try
             Dim _string As String = System.Drawing.ColorTranslator.ToHtml(value)
             Return _string

@@ -27,7 +27,7 @@ Namespace ThemeControl
         <DefaultValue(GetType(Boolean), "True"), _
          Category("表示"), _
          Description("テーマ表示が無効な時も、クラシック表示を独自の描画で行うか？を設定します。値の取得も可能です。")> _
-        Public Property ClassicOverrides() As Boolean
+        Public Property ClassicOverrides() As Boolean Implements IThemeControl.ClassicOverrides
             Get
                 Return Me.blnClassicOverrides
             End Get

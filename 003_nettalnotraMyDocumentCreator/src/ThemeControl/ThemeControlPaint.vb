@@ -205,6 +205,9 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
     End Enum
 
 #Region "ThemeControlPaint"
+    Protected Const S_OK As Integer = 0
+    Protected Const WM_THEMECHANGED As Integer = &H31A
+
     ' >Inst: UXTheme Event
     Public Delegate Sub ThemeChangedEventHandler(ByRef sender As Object)
     Public Event ThemeChanged As ThemeChangedEventHandler
@@ -378,6 +381,35 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
 #Region "GetThemePartsTrueSize Series"
     Public Function GetThemePartsTrueSize(ByVal partsclass As ThemePartsClass, ByVal parts As Integer, ByVal state As Integer, ByVal g As Graphics, ByRef partsSize As Size) As Boolean
         Return Me.GetThemePartsTrueSize(GetThemeHandle(partsclass), parts, state, g, partsSize)
+    End Function
+    ''' <summary>
+    ''' TS_TRUE で部品の本来のサイズを得る。partsSize は成功した時だけ書き換える。
+    ''' </summary>
+    Protected Function GetThemePartsTrueSize(ByRef themeh As ThemeHandle, ByVal parts As Integer, ByVal state As Integer, ByVal g As Graphics, ByRef partsSize As Size) As Boolean
+        Dim b As Boolean = False
+        Dim result As New Integer
+        Dim hdc As New IntPtr
+        Dim sz As New ThemeXP.SIZE
+        b = Me.InitializeThemeParts(themeh)
+        If b = True Then
+            Try
+                hdc = g.GetHdc()
+                result = ThemeXP.GetThemePartSize(themeh.Handle, hdc, parts, state, New ThemeXP.RECT, ThemeXP.THEMESIZE.TS_TRUE, sz)
+                If result = S_OK Then
+                    partsSize = New Size(sz.Width, sz.Height)
+                Else
+                    b = False
+                End If
+            Catch ex As Exception
+                b = False
+            Finally
+                Try
+                    g.ReleaseHdc(hdc)
+                Catch ex As Exception
+                End Try
+            End Try
+        End If
+        Return b
     End Function
 #End Region
 

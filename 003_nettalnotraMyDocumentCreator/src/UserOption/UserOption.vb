@@ -84,7 +84,7 @@ Public MustInherit Class UserOptionBase : Implements IUserOption
 		End Get
 	End Property
 
-	Public Sub setApplicationSection(ByRef appsec As IApplicationSection)
+	Public Sub setApplicationSection(ByRef appsec As IApplicationSection) Implements IUserOption.setApplicationSection
 
 		Me.myAppSection = appsec
 
