@@ -1,0 +1,2 @@
+' フォームを開くテストは同じスレッドで順に走らせる
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
