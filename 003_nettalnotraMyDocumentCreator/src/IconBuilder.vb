@@ -82,11 +82,11 @@ Public Class IconBuilder
 
             ' ビルドフォルダーを削除してから、新しくフォルダーを作る
             Me.strBuildFolder = Me.myProject.RootFolder
-            ' Example: RootFolder "C:\proj" with Version "2" gives "C:\proj\build2\".
-            If Right(Me.strBuildFolder, 1) <> "\" Then
-                Me.strBuildFolder &= "\"
+            ' Example: RootFolder "C:\proj" with Version "2" gives "C:\proj\build2\" (区切り文字はその OS のもの).
+            If Right(Me.strBuildFolder, 1) <> Path.DirectorySeparatorChar Then
+                Me.strBuildFolder &= Path.DirectorySeparatorChar
             End If
-            Me.strBuildFolder &= "build" & Me.myProject.Version & "\"
+            Me.strBuildFolder &= "build" & Me.myProject.Version & Path.DirectorySeparatorChar
 
             ' リビルドの場合はフォルダーをがらあきにしておく
             If Me.myProject.IsRebuild Then
