@@ -1,0 +1,66 @@
+Imports net.talnotra.MyDocumentCreator
+
+Public Class DialogTests
+
+    <Fact>
+    Public Sub EachDialogOpensWithItsResources()
+        Dim prj As New Project
+        Dim frms() As Form = {New BuildErrorForm(), New HowToBuildForm(), New RegisterLicenseForm(), New VersionForm(), New BuildForm(prj)}
+        For Each frm As Form In frms
+            ' BuildForm は開くとビルドを始める（レイヤがないのでエラーで閉じる）
+            frm.Show()
+            Application.DoEvents()
+            Assert.NotNull(frm.Icon)
+            If TypeOf frm Is VersionForm Then Assert.NotNull(CType(frm, VersionForm).PictureBox1.Image)
+            frm.Close()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub RegistrationIsRefusedAndTheVersionDialogShowsTheTrial()
+        Using frmMain As New MainForm()
+            Assert.False(frmMain.RegisterLicense("ID-1", "山田", "0000-0000"))
+            Assert.False(frmMain.LicenseRegistered)
+
+            Dim strLicense As String = Nothing
+            Using driver As New DialogDriver()
+                driver.Handle(Of VersionForm)(Sub(frm)
+                                                  strLicense = frm.lblLicense.Text
+                                                  frm.Close()
+                                              End Sub)
+                frmMain.ShowVersion()
+            End Using
+            Assert.Equal("この製品は 試用期間中 です。ライセンス登録よろしくお願いします", strLicense)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HowToBuildKeepsLicensedOptionsLockedWhileUnlicensed()
+        Using frm As New HowToBuildForm()
+            frm.PngIcon = True
+            frm.VistaPng = True
+            frm.Color256 = False
+            frm.LicenseRegistered = False
+            Assert.False(frm.PngIcon)
+            Assert.False(frm.VistaPng)
+            Assert.True(frm.Color256)
+            Assert.False(frm.chkPngIcon.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MainFormBoundsGoBackToSettingsAndComeBackAtStart()
+        Dim rect As New Rectangle(40, 30, 700, 500)
+        Using frmMain As New MainForm()
+            frmMain.Show()
+            frmMain.Bounds = rect
+            frmMain.Close()
+        End Using
+        Using frmMain As New MainForm()
+            frmMain.Show()
+            Assert.Equal(rect.Size, frmMain.Bounds.Size)
+            frmMain.Close()
+        End Using
+    End Sub
+
+End Class
