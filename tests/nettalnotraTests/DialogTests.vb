@@ -4,16 +4,19 @@ Public Class DialogTests
 
     <Fact>
     Public Sub EachDialogOpensWithItsResources()
-        Dim prj As New Project
-        Dim frms() As Form = {New BuildErrorForm(), New HowToBuildForm(), New RegisterLicenseForm(), New VersionForm(), New BuildForm(prj)}
-        For Each frm As Form In frms
-            ' BuildForm は開くとビルドを始める（レイヤがないのでエラーで閉じる）
+        For Each frm As Form In New Form() {New BuildErrorForm(), New HowToBuildForm(), New RegisterLicenseForm(), New VersionForm()}
             frm.Show()
             Application.DoEvents()
             Assert.NotNull(frm.Icon)
             If TypeOf frm Is VersionForm Then Assert.NotNull(CType(frm, VersionForm).PictureBox1.Image)
             frm.Close()
         Next
+        ' BuildForm は開くとビルドを始め、レイヤがないのでエラーで自分で閉じる
+        Using frmBuild As New BuildForm(New Project)
+            frmBuild.ShowDialog()
+            Assert.NotNull(frmBuild.Icon)
+            Assert.True(frmBuild.Result.BuildError)
+        End Using
     End Sub
 
     <Fact>

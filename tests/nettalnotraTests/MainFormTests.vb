@@ -125,7 +125,8 @@ Public Class MainFormTests
                                                   frm.chkPixel24.Checked = False
                                                   frm.btnOK.PerformClick()
                                               End Sub)
-            driver.Handle(Of BuildForm)(Sub(frm) If frm.Result IsNot Nothing Then frm.Close())
+            ' 成功時は完了の表示を待つ（エラーなら BuildForm が自分で閉じる）
+            driver.Handle(Of BuildForm)(Sub(frm) If frm.Text = "ビルド完了" Then frm.Close())
             frmMain.BuildProject(rebuild)
         End Using
     End Sub
