@@ -31,9 +31,15 @@ Public Class MainFormTests
         End Get
     End Property
 
+    ''' <summary>
+    ''' MainForm のノード → 項目の表
+    ''' </summary>
+    Private Function NodeTable() As Hashtable
+        Return CType(GetType(MainForm).GetField("colNodeToItem", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmMain), Hashtable)
+    End Function
+
     Private Function ItemOf(ByVal node As TreeNode) As Object
-        Dim fld As FieldInfo = GetType(MainForm).GetField("colNodeToItem", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Return CType(fld.GetValue(frmMain), Hashtable)(node)
+        Return NodeTable()(node)
     End Function
 
     Private Function ProjectOf() As Project
@@ -41,8 +47,7 @@ Public Class MainFormTests
     End Function
 
     Private Function NodeOf(ByVal item As Object) As TreeNode
-        Dim fld As FieldInfo = GetType(MainForm).GetField("colNodeToItem", BindingFlags.NonPublic Or BindingFlags.Instance)
-        For Each de As DictionaryEntry In CType(fld.GetValue(frmMain), Hashtable)
+        For Each de As DictionaryEntry In NodeTable()
             If de.Value Is item Then Return CType(de.Key, TreeNode)
         Next
         Return Nothing
