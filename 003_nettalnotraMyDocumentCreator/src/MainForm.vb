@@ -371,38 +371,39 @@ Public Class MainForm
             If Not Me.SaveProjectAs() Then Exit Sub
         End If
 
-        Dim frmHowTo As New HowToBuildForm
-        With frmHowTo
-            .Pixel16 = Me.myProject.Pixel16
-            .Pixel24 = Me.myProject.Pixel24
-            .Pixel32 = Me.myProject.Pixel32
-            .Pixel48 = Me.myProject.Pixel48
-            .PixcelVista = Me.myProject.PixelVista
-            .Color256 = Me.myProject.Color256
-            .PngIntroduction = Me.myProject.PngIntroduction
-            .PngPixel64 = Me.myProject.PngPixel64
-            .PngPixel128 = Me.myProject.PngPixel128
-            .PngIcon = Me.myProject.PngIcon
-            .FineThumbnail = Me.myProject.FineThumbnail
-            .VistaPng = Me.myProject.VistaPng
-            ' オプションの後に設定する（未登録ならライセンス機能を既定値に戻して無効にする）
-            .LicenseRegistered = Me.LicenseRegistered
-            .IsRebuild = rebuild
-            If .ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+        Using frmHowTo As New HowToBuildForm
+            With frmHowTo
+                .Pixel16 = Me.myProject.Pixel16
+                .Pixel24 = Me.myProject.Pixel24
+                .Pixel32 = Me.myProject.Pixel32
+                .Pixel48 = Me.myProject.Pixel48
+                .PixcelVista = Me.myProject.PixelVista
+                .Color256 = Me.myProject.Color256
+                .PngIntroduction = Me.myProject.PngIntroduction
+                .PngPixel64 = Me.myProject.PngPixel64
+                .PngPixel128 = Me.myProject.PngPixel128
+                .PngIcon = Me.myProject.PngIcon
+                .FineThumbnail = Me.myProject.FineThumbnail
+                .VistaPng = Me.myProject.VistaPng
+                ' オプションの後に設定する（未登録ならライセンス機能を既定値に戻して無効にする）
+                .LicenseRegistered = Me.LicenseRegistered
+                .IsRebuild = rebuild
+                If .ShowDialog(Me) <> DialogResult.OK Then Exit Sub
 
-            Me.myProject.Pixel16 = .Pixel16
-            Me.myProject.Pixel24 = .Pixel24
-            Me.myProject.Pixel32 = .Pixel32
-            Me.myProject.Pixel48 = .Pixel48
-            Me.myProject.PixelVista = .PixcelVista
-            Me.myProject.Color256 = .Color256
-            Me.myProject.PngIntroduction = .PngIntroduction
-            Me.myProject.PngPixel64 = .PngPixel64
-            Me.myProject.PngPixel128 = .PngPixel128
-            Me.myProject.PngIcon = .PngIcon
-            Me.myProject.FineThumbnail = .FineThumbnail
-            Me.myProject.VistaPng = .VistaPng
-        End With
+                Me.myProject.Pixel16 = .Pixel16
+                Me.myProject.Pixel24 = .Pixel24
+                Me.myProject.Pixel32 = .Pixel32
+                Me.myProject.Pixel48 = .Pixel48
+                Me.myProject.PixelVista = .PixcelVista
+                Me.myProject.Color256 = .Color256
+                Me.myProject.PngIntroduction = .PngIntroduction
+                Me.myProject.PngPixel64 = .PngPixel64
+                Me.myProject.PngPixel128 = .PngPixel128
+                Me.myProject.PngIcon = .PngIcon
+                Me.myProject.FineThumbnail = .FineThumbnail
+                Me.myProject.VistaPng = .VistaPng
+            End With
+        End Using
         Me.myProject.IsRebuild = rebuild
 
         Dim frmBuild As New BuildForm(Me.myProject)
@@ -414,6 +415,7 @@ Public Class MainForm
             Me.frmBuildError.SetResult(frmBuild.Result, Me.colNodeToItem)
             Me.frmBuildError.Show(Me)
         End If
+        frmBuild.Dispose()
     End Sub
 
     Friend Sub ShowVersion()
@@ -421,6 +423,7 @@ Public Class MainForm
         frmVersion.frmParent = Me
         frmVersion.RefreshLicense()
         frmVersion.ShowDialog(Me)
+        frmVersion.Dispose()
     End Sub
 #End Region
 

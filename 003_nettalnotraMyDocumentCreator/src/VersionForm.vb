@@ -71,6 +71,7 @@ Partial Public Class VersionForm
         ' Passed on so the registration form knows a licence is already registered.
         frmLic.IsReregistration = Me.blnIsReregistration
         frmLic.ShowDialog()
+        frmLic.Dispose()
         ' ShowDialog blocks until the form closes, so this shows the new status.
         Me.RefreshLicense()
     End Sub

@@ -25,15 +25,39 @@ Public Class DialogTests
             Assert.False(frmMain.RegisterLicense("ID-1", "山田", "0000-0000"))
             Assert.False(frmMain.LicenseRegistered)
 
+            ' バージョン情報 → 登録 → 名前なしで OK → 拒否のメッセージを閉じる → 各ダイアログを閉じる。
+            ' ボタンはタイマーの外（BeginInvoke）で押す。タイマーはモーダルの中で入れ子に動かないため。
             Dim strLicense As String = Nothing
+            Dim intStep As Integer = 0
             Using driver As New DialogDriver()
-                driver.Handle(Of VersionForm)(Sub(frm)
-                                                  strLicense = frm.lblLicense.Text
-                                                  frm.Close()
-                                              End Sub)
+                driver.Handle(Of Form)(Sub(frm)
+                                           If intStep = 0 AndAlso TypeOf frm Is VersionForm Then
+                                               intStep = 1
+                                               frm.BeginInvoke(New MethodInvoker(AddressOf CType(frm, VersionForm).btnLicense.PerformClick))
+                                           ElseIf intStep = 1 AndAlso TypeOf frm Is RegisterLicenseForm Then
+                                               intStep = 2
+                                               frm.BeginInvoke(New MethodInvoker(AddressOf CType(frm, RegisterLicenseForm).btnOK.PerformClick))
+                                           ElseIf intStep = 2 AndAlso frm.GetType().DeclaringType Is GetType(MessageBox) Then
+                                               intStep = 3
+                                               frm.Close()
+                                           ElseIf intStep = 3 AndAlso TypeOf frm Is RegisterLicenseForm Then
+                                               intStep = 4
+                                               frm.Close()
+                                           ElseIf intStep = 4 AndAlso TypeOf frm Is VersionForm Then
+                                               intStep = 5
+                                               strLicense = CType(frm, VersionForm).lblLicense.Text
+                                               frm.Close()
+                                           End If
+                                       End Sub)
                 frmMain.ShowVersion()
             End Using
+            Assert.Equal(5, intStep)
             Assert.Equal("この製品は 試用期間中 です。ライセンス登録よろしくお願いします", strLicense)
+            ' 閉じたダイアログとメッセージボックスの後始末が終了処理のスレッドで落ちないこと
+            For intCount As Integer = 1 To 2
+                GC.Collect()
+                GC.WaitForPendingFinalizers()
+            Next
         End Using
     End Sub
 
