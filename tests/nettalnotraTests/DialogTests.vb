@@ -26,7 +26,7 @@ Public Class DialogTests
             Assert.False(frmMain.LicenseRegistered)
 
             ' バージョン情報 → 登録 → 名前なしで OK → 拒否のメッセージを閉じる → 各ダイアログを閉じる。
-            ' ボタンはタイマーの外（BeginInvoke）で押す。タイマーはモーダルの中で入れ子に動かないため。
+            ' ボタンはタイマーの外（BeginInvoke）で押し、ティックを次のモーダルダイアログの前に終える。
             Dim strLicense As String = Nothing
             Dim intStep As Integer = 0
             Using driver As New DialogDriver()
