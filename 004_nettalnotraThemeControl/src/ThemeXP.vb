@@ -103,9 +103,7 @@ Public Class ThemeXP
     End Enum
 
     Public Enum THEMESIZE As Integer
-        TS_MIN = 0
         TS_TRUE = 1
-        TS_DRAW = 2
     End Enum
 
     ''' <summary>

@@ -47,10 +47,7 @@ Public Class MainFormTests
     End Function
 
     Private Function NodeOf(ByVal item As Object) As TreeNode
-        For Each de As DictionaryEntry In NodeTable()
-            If de.Value Is item Then Return CType(de.Key, TreeNode)
-        Next
-        Return Nothing
+        Return CType(GetType(MainForm).GetMethod("FindNode", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmMain, New Object() {item}), TreeNode)
     End Function
 
     ''' <summary>
