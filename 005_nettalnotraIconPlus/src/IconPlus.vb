@@ -51,15 +51,15 @@ Public Class IconPlus
     Private intColorDepth As Integer
     Private blnColorDepth As Boolean = False
 
-    <DllImport("Gdi32", CallingConvention:=CallingConvention.Cdecl)> _
+    <DllImport("Gdi32", CallingConvention:=CallingConvention.StdCall)> _
     Public Shared Function GetDeviceCaps(ByVal hDC As IntPtr, ByVal nIndex As Integer) As Integer
     End Function
 
-    <DllImport("Gdi32", CharSet:=CharSet.Auto, CallingConvention:=CallingConvention.Cdecl)> _
+    <DllImport("Gdi32", CharSet:=CharSet.Auto, CallingConvention:=CallingConvention.StdCall)> _
     Private Shared Function CreateDC(ByVal lpszDriver As String, ByVal lpszDeviceName As String, ByVal lpszOutput As String, ByVal devMode As IntPtr) As IntPtr
     End Function
 
-    <DllImport("Gdi32", CallingConvention:=CallingConvention.Cdecl)> _
+    <DllImport("Gdi32", CallingConvention:=CallingConvention.StdCall)> _
     Private Shared Function DeleteDC(ByVal hDC As IntPtr) As Boolean
     End Function
 
@@ -99,19 +99,23 @@ Public Class IconPlus
     ''' Both declarations bind the same ExtractIconEx. Each takes an array only for the size it
     ''' wants, and callers pass IntPtr.Zero for the other, so exactly one handle is filled.
     ''' </summary>
-    <DllImport("shell32.dll", EntryPoint:="ExtractIconEx", CallingConvention:=CallingConvention.Cdecl)> _
+    <DllImport("shell32.dll", EntryPoint:="ExtractIconEx", CallingConvention:=CallingConvention.StdCall)> _
     Private Shared Function ExtractSmallIconEx(ByVal lpszFile As String, ByVal nIconIndex As Integer, ByVal phiconLarge As IntPtr, ByVal phiconSmall() As IntPtr, ByVal nIcons As Integer) As Boolean
     End Function
 
-    <DllImport("shell32.dll", EntryPoint:="ExtractIconEx", CallingConvention:=CallingConvention.Cdecl)> _
+    <DllImport("shell32.dll", EntryPoint:="ExtractIconEx", CallingConvention:=CallingConvention.StdCall)> _
     Private Shared Function ExtractLargeIconEx(ByVal lpszFile As String, ByVal nIconIndex As Integer, ByVal phiconLarge() As IntPtr, ByVal phiconSmall As IntPtr, ByVal nIcons As Integer) As Boolean
     End Function
 
-    <DllImport("user32", CallingConvention:=CallingConvention.Cdecl)> _
+    <DllImport("user32", CallingConvention:=CallingConvention.StdCall)> _
     Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
     End Function
 
-    <DllImport("user32", CallingConvention:=CallingConvention.Cdecl)> _
+    <DllImport("Gdi32", CallingConvention:=CallingConvention.StdCall)> _
+    Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
+    End Function
+
+    <DllImport("user32", CallingConvention:=CallingConvention.StdCall)> _
     Private Shared Function GetIconInfo(ByVal hIcon As IntPtr, ByRef piconinfo As ICONINFO) As Boolean
     End Function
 
@@ -126,7 +130,11 @@ Public Class IconPlus
         Dim bmParent As BitmapData = bmSource.LockBits(rectangle, ImageLockMode.ReadOnly, bmSource.PixelFormat)
         ' Reading the same pixel bytes as 32bppArgb makes the fourth byte of each pixel count as
         ' alpha, so transparent areas stay transparent.
-        Dim bmTarget As New Bitmap(bmParent.Width, bmParent.Height, bmParent.Stride, PixelFormat.Format32bppArgb, bmParent.Scan0)
+        ' The copy is made while the bits are still locked, so the result owns its own pixels.
+        Dim bmTarget As Bitmap
+        Using bmAlpha As New Bitmap(bmParent.Width, bmParent.Height, bmParent.Stride, PixelFormat.Format32bppArgb, bmParent.Scan0)
+            bmTarget = New Bitmap(bmAlpha)
+        End Using
 
         bmSource.UnlockBits(bmParent)
 
@@ -148,9 +156,24 @@ Public Class IconPlus
 
         bmTemp = System.Drawing.Bitmap.FromHbitmap(bmpColor)
 
-        DestroyIcon(bmpColor)
+        ' GetIconInfo hands over two bitmaps, which are GDI objects and not icons.
+        DeleteObject(bmpColor)
+        DeleteObject(ii.hbmMask)
 
-        Return New Bitmap(FixAlphaBitmap(bmTemp))
+        Dim bmAlpha As Bitmap = FixAlphaBitmap(bmTemp)
+        bmTemp.Dispose()
+        Return bmAlpha
+    End Function
+
+    ''' <summary>
+    ''' Copies the icon into one that owns its handle and destroys the given handle. A zero handle,
+    ''' left when the file or index has no icon, gives Nothing.
+    ''' </summary>
+    Private Shared Function IconFromHandle(ByVal hIcon As IntPtr) As Icon
+        If hIcon = IntPtr.Zero Then Return Nothing
+        Dim icoCopy As Icon = CType(Icon.FromHandle(hIcon).Clone(), Icon)
+        DestroyIcon(hIcon)
+        Return icoCopy
     End Function
 
     Public Shared Function GetAssociatedIcon(ByVal FileName As String, Optional ByVal size As IconSize = IconSize.System) As Icon
@@ -167,7 +190,7 @@ Public Class IconPlus
                 nRet = SHGetFileInfo(FileName, 0, SHFileInfo, System.Runtime.InteropServices.Marshal.SizeOf(SHFileInfo), SHGFI_ICON Or SHGFI_SHELLICONSIZE)
         End Select
 
-        Return Icon.FromHandle(SHFileInfo.hIcon)
+        Return IconFromHandle(SHFileInfo.hIcon)
     End Function
 
     Public Shared Function GetExtensionsIcon(ByVal Extension As String, Optional ByVal size As IconSize = IconSize.System) As Icon
@@ -214,7 +237,7 @@ Public Class IconPlus
                 ExtractLargeIconEx(ExtensionsIconFileName, ExtensionsIconIndex, ExtensionsIconHandle, IntPtr.Zero, 1)
         End Select
 
-        Return Icon.FromHandle(ExtensionsIconHandle(0))
+        Return IconFromHandle(ExtensionsIconHandle(0))
     End Function
 
     ''' <summary>
@@ -259,6 +282,6 @@ Public Class IconPlus
                 ExtractLargeIconEx(IconFile, iconindex, ShellIconHandle, IntPtr.Zero, 1)
         End Select
 
-        Return Icon.FromHandle(ShellIconHandle(0))
+        Return IconFromHandle(ShellIconHandle(0))
     End Function
 End Class

@@ -1,6 +1,6 @@
 Public Class MultiIconReader
 	''' <summary>
-	''' Reads the 6-byte icon directory header from the current position of the shared stream, so it
+	''' Reads the 6-byte icon directory header from the current position of the reader's stream, so it
 	''' must be built right after ReadIconFile has rewound the stream to 0.
 	''' </summary>
 	Private Class IconHeader
@@ -11,10 +11,10 @@ Public Class MultiIconReader
 		' Count
 		Public Count As Short
 
-		Public Sub New()
-			' The reader is not closed, so the shared stream stays open and each later reader
+		Public Sub New(ByVal streamIconRead As System.IO.MemoryStream)
+			' The reader is not closed, so the stream stays open and each later reader
 			' continues from the position this one leaves.
-			Dim brStream As New System.IO.BinaryReader(MultiIconReader.streamIconRead)
+			Dim brStream As New System.IO.BinaryReader(streamIconRead)
 			With Me
 				'
 				'init
@@ -45,10 +45,10 @@ Public Class MultiIconReader
 		' Image Offset
 		Public ImageOffset As Integer
 		'
-		Public Sub New()
+		Public Sub New(ByVal streamIconRead As System.IO.MemoryStream)
 			' Each entry consumes 16 bytes, so entries must be built in file order straight after
 			' the header.
-			Dim brStream As New System.IO.BinaryReader(MultiIconReader.streamIconRead)
+			Dim brStream As New System.IO.BinaryReader(streamIconRead)
 			With Me
 				'
 				'init
@@ -66,7 +66,7 @@ Public Class MultiIconReader
 		End Sub
 	End Class 'IconEntry
 	'
-	Private Shared streamIconRead As System.IO.MemoryStream
+	Private streamIconRead As System.IO.MemoryStream
 	'
 	Private myIconHeader As IconHeader
 	Private colIconEntry As New ArrayList
@@ -74,19 +74,18 @@ Public Class MultiIconReader
 		'
 		ReadIconFile(FileName)
 		' The header is read first and its Count decides how many 16-byte entries follow.
-		myIconHeader = New IconHeader
+		myIconHeader = New IconHeader(streamIconRead)
 		Dim x As Int32
 		Dim Cnt As Int32 = myIconHeader.Count
 		For x = 1 To Cnt
-			colIconEntry.Add(New IconEntry)
+			colIconEntry.Add(New IconEntry(streamIconRead))
 		Next
 		'
 	End Sub
 	Private Sub ReadIconFile(ByVal FileName As String)
 		Dim fsA As New System.IO.FileStream(FileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
-		' VB array bounds are upper indexes, so the buffer and the memory stream are one byte
-		' longer than the file.
-		Dim baTmp(CInt(fsA.Length)) As Byte
+		' VB array bounds are upper indexes, so the last index is one less than the file length.
+		Dim baTmp(CInt(fsA.Length) - 1) As Byte
 		fsA.Read(baTmp, 0, CInt(fsA.Length))
 		fsA.Close()
 		'
@@ -99,7 +98,8 @@ Public Class MultiIconReader
 		Dim newValue As System.Drawing.Size
 
 		For Each orgValue In colIconEntry
-			newValue = New System.Drawing.Size(CType(orgValue, IconEntry).Width, CType(orgValue, IconEntry).Height)
+			' A stored 0 means 256 in the ICO format.
+			newValue = New System.Drawing.Size(If(CType(orgValue, IconEntry).Width = 0, 256, CType(orgValue, IconEntry).Width), If(CType(orgValue, IconEntry).Height = 0, 256, CType(orgValue, IconEntry).Height))
 			RetVal.Add(newValue)
 		Next
 		'
@@ -114,7 +114,7 @@ Public Class MultiIconReader
 		   CLng(myIE.BytesInResource) > streamIconRead.Length - CLng(myIE.ImageOffset) Then
 			Throw New System.IO.InvalidDataException("The icon entry points outside the icon file.")
 		End If
-		Dim baTemp(myIE.BytesInResource) As Byte
+		Dim baTemp(myIE.BytesInResource - 1) As Byte
 		Dim newIcon As System.Drawing.Icon
 		Dim newIconHeader As Short = 1
 		' 22 is the 6-byte header plus one 16-byte entry, so the image data starts right after the

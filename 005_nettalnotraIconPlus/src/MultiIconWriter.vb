@@ -102,8 +102,9 @@ Public Class MultiIconWriter
 	Private Function NewIcon(ByVal ColorType As ICONTYPE, ByVal Width As Int32, ByVal Height As Int32, ByRef Ico As ICONDATA) As Boolean
 		' Check parameters
 		If Not (Width <= 0 Or Height <= 0) AndAlso Not (ColorType < 0 Or ColorType > 4) Then
-			' Set global icondata values
-			ReDim Ico.Data(Width - 1, Height - 1)
+			' Set global icondata values. Data gets a multiple of 8 columns, so packing eight pixels
+			' per byte may read past the width; those columns hold 0.
+			ReDim Ico.Data(((Width + 7) \ 8) * 8 - 1, Height - 1)
 			Ico.Width = Width
 			Ico.Height = Height
 			Ico.ColorType = ColorType
@@ -236,7 +237,7 @@ Public Class MultiIconWriter
 		' The 'bit string' (byte array) must be long enough to contain all of the bits.
 		Dim nTemp As Int32
 		' Calc proper bitstring length
-		nTemp = CInt(Width * BitCount / 8)
+		nTemp = Width * BitCount \ 8
 		Select Case BitCount
 			Case 1
 				If Width Mod 8 <> 0 Then nTemp = nTemp + 1
@@ -342,7 +343,7 @@ Public Class MultiIconWriter
 				For y = ico.Height - 1 To 0 Step -1
 					For j = 0 To ico.Width - 1 Step 8
 						' Eight pixels per byte with the leftmost in the high bit. Reading j to
-						' j+7 means Width must be a multiple of 8.
+						' j+7 stays inside Data, whose columns are a multiple of 8.
 						byteValue = (ico.Data(j + 0, y).Color * CInt(2 ^ 7)) + _
 							 (ico.Data(j + 1, y).Color * CInt(2 ^ 6)) + _
 							 (ico.Data(j + 2, y).Color * CInt(2 ^ 5)) + _
@@ -355,7 +356,7 @@ Public Class MultiIconWriter
 						' the pixel data stay zero as row padding.
 						xorData(jj * xWidthXOR + x) = CByte(byteValue)
 						x = x + 1
-						If x = (ico.Width \ 8) Then
+						If x = ((ico.Width + 7) \ 8) Then
 							jj = jj + 1
 							x = 0
 						End If
@@ -369,7 +370,7 @@ Public Class MultiIconWriter
 							  ico.Data(j + 1, y).Color)
 						xorData(jj * xWidthXOR + x) = CByte(byteValue)
 						x = x + 1
-						If x = (ico.Width \ 2) Then
+						If x = ((ico.Width + 1) \ 2) Then
 							jj = jj + 1
 							x = 0
 						End If
@@ -427,7 +428,7 @@ Public Class MultiIconWriter
 		For y = ico.Height - 1 To 0 Step -1
 			For j = 0 To ico.Width - 1 Step 8
 				' A Trans pixel sets its mask bit, which marks it transparent. This loop runs for
-				' every depth, so every width must be a multiple of 8.
+				' every depth; the columns past the width are Normal.
 				byteValue = (ico.Data(j + 0, y).clType * CInt(2 ^ 7)) + _
 					 (ico.Data(j + 1, y).clType * CInt(2 ^ 6)) + _
 					 (ico.Data(j + 2, y).clType * CInt(2 ^ 5)) + _
@@ -439,7 +440,7 @@ Public Class MultiIconWriter
 				andData(jj * xWidthAND + x) = CByte(byteValue)
 				'
 				x = x + 1
-				If x = (ico.Width \ 8) Then
+				If x = ((ico.Width + 7) \ 8) Then
 					jj = jj + 1
 					x = 0
 				End If
@@ -505,16 +506,21 @@ Public Class MultiIconWriter
 					Case ICONTYPE.Col_FULL
 						' R sits in the low byte so Col2RGB can split it back.
 						tmp.Data(i, j).Color = c.B * 256 * 256 + c.G * 256 + c.R
-					Case ICONTYPE.Col_256
+					Case ICONTYPE.Col_2, ICONTYPE.Col_16, ICONTYPE.Col_256
 						Dim col As New System.Drawing.Color
 						' Alpha is forced to 255, so pixels with the same RGB but different alpha
 						' share one palette index.
 						col = System.Drawing.Color.FromArgb(255, c.R, c.G, c.B)
-						If Not icoList.ContainsKey(col) Then
+						If icoList.ContainsKey(col) Then
+							xRet = CInt(icoList(col))
+						ElseIf icoList.Count < tmp.Pal.Length Then
 							' A new colour gets the next index in first-seen order.
-							icoList.Add(col, icoList.Count)
+							xRet = icoList.Count
+							icoList.Add(col, xRet)
+						Else
+							' The palette is full, so the nearest colour's index is used.
+							xRet = NearestPaletteIndex(icoList, col)
 						End If
-						xRet = CInt(icoList(col))
 						tmp.Data(i, j).Color = xRet
 				End Select
 				' For every type, alpha below 128 marks the pixel transparent in the AND mask.
@@ -525,7 +531,7 @@ Public Class MultiIconWriter
 			Next
 		Next
 		Select Case type
-			Case ICONTYPE.Col_256
+			Case ICONTYPE.Col_2, ICONTYPE.Col_16, ICONTYPE.Col_256
 				colors = New SortedList
 				' Keys and values are swapped and sorted by index, so palette slot n holds the
 				' colour that was given index n.
@@ -550,6 +556,22 @@ Public Class MultiIconWriter
 
 		colIcon.Add(tmp)
 	End Sub
+	'__________________________________________________
+	' Returns the index of the listed colour nearest to col.
+	'
+	Private Function NearestPaletteIndex(ByVal icoList As Hashtable, ByVal col As System.Drawing.Color) As Int32
+		Dim lMin As Int32 = Int32.MaxValue
+		Dim lDistance As Int32
+		Dim darr As DictionaryEntry
+		For Each darr In icoList
+			Dim c As System.Drawing.Color = CType(darr.Key, System.Drawing.Color)
+			lDistance = (CInt(c.R) - col.R) * (CInt(c.R) - col.R) + (CInt(c.G) - col.G) * (CInt(c.G) - col.G) + (CInt(c.B) - col.B) * (CInt(c.B) - col.B)
+			If lDistance < lMin Then
+				lMin = lDistance
+				NearestPaletteIndex = CInt(darr.Value)
+			End If
+		Next
+	End Function
 
 	Private blnFineThumbnail As Boolean = True
 	Public Property FineThumbnail() As Boolean

@@ -221,7 +221,7 @@ Public Class MainFormTests
         Dim reader As New MultiIconReader(strFolder & "build0" & Path.DirectorySeparatorChar & "Red Folder M.ico")
         Dim widths As List(Of Integer) = reader.Sizes.Cast(Of Size)().Select(Function(s) s.Width).Distinct().ToList()
         ' 256 は幅 0 で記録される。24 は選んでいない
-        Assert.Equal(New Integer() {0, 16, 32, 48}, widths.OrderBy(Function(w) w).ToArray())
+        Assert.Equal(New Integer() {16, 32, 48, 256}, widths.OrderBy(Function(w) w).ToArray())
         ' 未登録なので 256 色のエントリが必ず入る（16, 32, 48 の 3 つ）
         Assert.Equal(7, reader.Count)
     End Sub

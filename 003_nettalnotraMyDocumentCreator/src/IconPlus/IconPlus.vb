@@ -81,18 +81,18 @@ Public Class IconPlus
 
     <DllImport("Gdi32", EntryPoint:="GetDeviceCaps", SetLastError:=False, _
       ExactSpelling:=False, CallingConvention:= _
-      CallingConvention.Cdecl)> Public Shared Function GetDeviceCaps(ByVal hDC As IntPtr, _
+      CallingConvention.StdCall)> Public Shared Function GetDeviceCaps(ByVal hDC As IntPtr, _
       ByVal nIndex As Integer) As Integer
     End Function
 
     <DllImport("Gdi32", EntryPoint:="CreateDC", SetLastError:=False, CharSet:=CharSet _
-      .Auto, ExactSpelling:=False, CallingConvention:=CallingConvention.Cdecl)> Private Shared _
+      .Auto, ExactSpelling:=False, CallingConvention:=CallingConvention.StdCall)> Private Shared _
     Function CreateDC(ByVal lpszDriver As String, ByVal lpszDeviceName As String, _
     ByVal lpszOutput As String, ByVal devMode As IntPtr) As IntPtr
     End Function
 
     <DllImport("Gdi32", EntryPoint:="DeleteDC", SetLastError:=False, _
-      ExactSpelling:=False, CallingConvention:=CallingConvention.Cdecl)> Private _
+      ExactSpelling:=False, CallingConvention:=CallingConvention.StdCall)> Private _
     Shared Function DeleteDC(ByVal hDC As IntPtr) As Boolean
     End Function
 
@@ -101,24 +101,29 @@ Public Class IconPlus
     ''' small slot, with IntPtr.Zero passed for the other.
     ''' </summary>
     <DllImport("shell32.dll", EntryPoint:="ExtractIconEx", CallingConvention:= _
-    CallingConvention.Cdecl)> Private Shared Function ExtractSmallIconEx(ByVal lpszFile As String, _
+    CallingConvention.StdCall)> Private Shared Function ExtractSmallIconEx(ByVal lpszFile As String, _
     ByVal nIconIndex As Integer, ByVal phiconLarge As IntPtr, ByVal phiconSmall() As IntPtr, _
     ByVal nIcons As Integer) As Boolean
     End Function
 
     <DllImport("shell32.dll", EntryPoint:="ExtractIconEx", CallingConvention:= _
-    CallingConvention.Cdecl)> Private Shared Function ExtractLargeIconEx(ByVal lpszFile As String, _
+    CallingConvention.StdCall)> Private Shared Function ExtractLargeIconEx(ByVal lpszFile As String, _
     ByVal nIconIndex As Integer, ByVal phiconLarge() As IntPtr, ByVal phiconSmall As IntPtr, _
      ByVal nIcons As Integer) As Boolean
     End Function
 
     <DllImport("user32", EntryPoint:="DestroyIcon", _
-    CallingConvention:=CallingConvention.Cdecl)> Private Shared Function DestroyIcon(ByVal _
+    CallingConvention:=CallingConvention.StdCall)> Private Shared Function DestroyIcon(ByVal _
     hIcon As IntPtr) As Boolean
     End Function
 
+    <DllImport("Gdi32", EntryPoint:="DeleteObject", _
+    CallingConvention:=CallingConvention.StdCall)> Private Shared Function DeleteObject(ByVal _
+    hObject As IntPtr) As Boolean
+    End Function
+
     <DllImport("user32", EntryPoint:="GetIconInfo", _
-    CallingConvention:=CallingConvention.Cdecl)> Private Shared Function GetIconInfo(ByVal hIcon _
+    CallingConvention:=CallingConvention.StdCall)> Private Shared Function GetIconInfo(ByVal hIcon _
     As IntPtr, ByRef piconinfo As ICONINFO) As Boolean
     End Function
 
@@ -137,8 +142,12 @@ Public Class IconPlus
         Dim rectLock As New Rectangle(0, 0, bmSource.Width, bmSource.Height)
         Dim data As System.Drawing.Imaging.BitmapData = bmSource.LockBits(rectLock, Drawing.Imaging.ImageLockMode.ReadOnly, bmSource.PixelFormat)
         ' This reads the source pixels as 32-bit ARGB so the alpha byte of each pixel acts as
-        ' transparency; the source must therefore hold 4 bytes per pixel.
-        Dim bitmap As New Drawing.Bitmap(data.Width, data.Height, data.Stride, System.Drawing.Imaging.PixelFormat.Format32bppArgb, data.Scan0)
+        ' transparency; the source must therefore hold 4 bytes per pixel. The copy is made while
+        ' the bits are still locked, so the result owns its own pixels.
+        Dim bitmap As Drawing.Bitmap
+        Using bmAlpha As New Drawing.Bitmap(data.Width, data.Height, data.Stride, System.Drawing.Imaging.PixelFormat.Format32bppArgb, data.Scan0)
+            bitmap = New Drawing.Bitmap(bmAlpha)
+        End Using
         bmSource.UnlockBits(data)
         Return bitmap
     End Function
@@ -155,13 +164,26 @@ Public Class IconPlus
         ' result comes from its alpha channel alone.
         bm_Mask = iInfo.hbmColor
         bm = Bitmap.FromHbitmap(bm_Mask)
-        DestroyIcon(bm_Mask)
-        ' The bitmap from FixAlphaBitmap uses the source's pixel memory, so it is copied into a
-        ' new Bitmap that owns its pixels.
-        Return New Bitmap(FixAlphaBitmap(bm))
+        ' GetIconInfo hands over two bitmaps, which are GDI objects and not icons.
+        DeleteObject(bm_Mask)
+        DeleteObject(iInfo.hbmMask)
+        Dim bmAlpha As Bitmap = FixAlphaBitmap(bm)
+        bm.Dispose()
+        Return bmAlpha
 
     End Function
 
+
+    ''' <summary>
+    ''' Copies the icon into one that owns its handle and destroys the given handle. A zero handle,
+    ''' left when the file or index has no icon, gives Nothing.
+    ''' </summary>
+    Private Shared Function IconFromHandle(ByVal hIcon As IntPtr) As System.Drawing.Icon
+        If hIcon = IntPtr.Zero Then Return Nothing
+        Dim ic As System.Drawing.Icon = System.Drawing.Icon.FromHandle(hIcon).Clone()
+        DestroyIcon(hIcon)
+        Return ic
+    End Function
 
     ''' <summary> 
     ''' Describes requested icon size 
@@ -201,7 +223,7 @@ Public Class IconPlus
                 iHandle = SHGetFileInfo(FileName, 0, sfi, Marshal.SizeOf(sfi), SHGFI_ICON Or SHGFI_SHELLICONSIZE)
         End Select
         ' The icon handle comes from sfi.hIcon as filled by SHGetFileInfo; iHandle is not used.
-        Dim ic As System.Drawing.Icon = System.Drawing.Icon.FromHandle(sfi.hIcon)
+        Dim ic As System.Drawing.Icon = IconFromHandle(sfi.hIcon)
         Return ic
     End Function
 
@@ -247,7 +269,7 @@ Public Class IconPlus
             Case IconSize.Large, IconSize.System
                 ExtractLargeIconEx(sFile, nIndex, sHandles, IntPtr.Zero, 1)
         End Select
-        _icon = System.Drawing.Icon.FromHandle(sHandles _
+        _icon = IconFromHandle(sHandles _
         (0))
         Return _icon
     End Function
@@ -291,7 +313,7 @@ Public Class IconPlus
             Case IconSize.Large, IconSize.System
                 ExtractLargeIconEx("shell32.dll", iconindex, sHandles, IntPtr.Zero, 1)
         End Select
-        Return System.Drawing.Icon.FromHandle(sHandles(0))
+        Return IconFromHandle(sHandles(0))
     End Function
 End Class
 

@@ -71,7 +71,7 @@ Public Class MultiIconReader
         Public Type As Short
         Public Count As Short
 
-        Public Sub New()            ' create object, read header from stream
+        Public Sub New(ByVal streamIconRead As MemoryStream)            ' create object, read header from stream
 
             ' The reader is left undisposed because disposing a BinaryReader closes its stream,
             ' which is still needed for the entries and for image data.
@@ -115,9 +115,9 @@ Public Class MultiIconReader
         Public BitCount As Short
         Public BytesInResource As Integer
         Public ImageOffset As Integer
-        Public Sub New()            ' create object, read icon info from from stream
+        Public Sub New(ByVal streamIconRead As MemoryStream)            ' create object, read icon info from from stream
 
-            ' Each entry advances the shared stream by exactly 16 bytes, so entries must be
+            ' Each entry advances the reader's stream by exactly 16 bytes, so entries must be
             ' created one after another straight after the header.
             Dim brIconEntry As BinaryReader = New BinaryReader(streamIconRead)
 
@@ -136,7 +136,7 @@ Public Class MultiIconReader
 #Region " Private Vars "
     Private myIconHeader As IconHeader                      ' my IconHeader
     Private colIconEntry As ArrayList = New ArrayList()     ' my collection of IconEntry
-    Private Shared streamIconRead As MemoryStream           ' work stream
+    Private streamIconRead As MemoryStream                  ' work stream
 #End Region
 
 #Region " Public "
@@ -152,11 +152,11 @@ Public Class MultiIconReader
 
         ' The header must be read before the entries, since both read in sequence from
         ' streamIconRead: 6 header bytes, then 16 bytes per entry.
-        myIconHeader = New IconHeader()                         ' read header from the stream
+        myIconHeader = New IconHeader(streamIconRead)           ' read header from the stream
 
         ' Count is a signed Short, so a zero or negative count reads no entries.
         For iCount = 1 To myIconHeader.Count
-            colIconEntry.Add(New IconEntry())                   ' read all icon info from the stream
+            colIconEntry.Add(New IconEntry(streamIconRead))     ' read all icon info from the stream
         Next
 
     End Sub
@@ -173,7 +173,7 @@ Public Class MultiIconReader
         Dim fsIconFile As New FileStream(FileName, FileMode.Open, FileAccess.Read)  ' my file
         ' CInt throws OverflowException for a file longer than Integer.MaxValue bytes.
         Dim iFileLength As Integer = CInt(fsIconFile.Length)
-        Dim byFileData(iFileLength) As Byte
+        Dim byFileData(iFileLength - 1) As Byte
 
         fsIconFile.Read(byFileData, 0, iFileLength)         ' read in the file content into my byte array
         fsIconFile.Close()                                  ' close file stream
@@ -196,9 +196,8 @@ Public Class MultiIconReader
 
         For Each icnEntry In colIconEntry
             With icnEntry
-                ' The bytes are reported as stored; a 0 width or height, which means 256 in the
-                ' ICO format, appears here as 0.
-                alResolutions.Add(New Size(CInt(.Width), CInt(.Height)))    ' add new Size object to my list
+                ' A 0 width or height means 256 in the ICO format.
+                alResolutions.Add(New Size(If(.Width = 0, 256, CInt(.Width)), If(.Height = 0, 256, CInt(.Height))))    ' add new Size object to my list
             End With
         Next
 
@@ -245,7 +244,7 @@ Public Class MultiIconReader
             Throw New InvalidDataException("Icon entry data lies outside the icon file.")
         End If
 
-        byIconData = New Byte(btIconEntry.BytesInResource) {}           ' read my image strip
+        byIconData = New Byte(btIconEntry.BytesInResource - 1) {}       ' read my image strip
 
         msIconGen = New MemoryStream()                                  ' create new stream
         bwStreamWriter = New BinaryWriter(msIconGen)                    ' prepare to write

@@ -124,8 +124,8 @@ Public Class MultiIconWriter
         ElseIf ColorType < 0 Or ColorType > 4 Then
 
         Else
-            'メモリー確保
-            ReDim Ico.Data(Width - 1, Height - 1)
+            'メモリー確保（8 ピクセルずつ詰めるとき右端を越えて読めるよう、幅は 8 の倍数に切り上げる）
+            ReDim Ico.Data(((Width + 7) \ 8) * 8 - 1, Height - 1)
             Ico.Width = Width
             Ico.Height = Height
             Ico.ColorType = ColorType
@@ -271,9 +271,8 @@ Public Class MultiIconWriter
     Private Function GetbWidth(ByVal Width As Integer, ByVal BitCount As Integer) As Integer
         Dim bWidth As Integer
 
-        ' Width * BitCount / 8 is a Double that is rounded on assignment, not truncated. The
-        ' Select below then adds the byte for a partly filled last byte.
-        bWidth = Width * BitCount / 8
+        ' Width * BitCount \ 8 drops a partly filled last byte, which the Select below then adds.
+        bWidth = Width * BitCount \ 8
 
 
         '変則部分
@@ -410,8 +409,8 @@ Public Class MultiIconWriter
                 ' step packs eight pixels into one byte, with the leftmost pixel in the high bit.
                 For i = ico.Height - 1 To 0 Step -1
                     For j = 0 To ico.Width - 1 Step 8
-                        ' This reads Data(j + 7, i), so the width must be a multiple of 8 or the
-                        ' index runs past the array.
+                        ' This reads Data(j + 7, i); NewIcon sizes Data to a multiple of 8 columns,
+                        ' and the columns past the width hold 0.
                         col = ico.Data(j, i).Color * 128 + ico.Data(j + 1, i).Color * 64 + ico.Data(j + 2, i).Color * 32 + _
                               ico.Data(j + 3, i).Color * 16 + ico.Data(j + 4, i).Color * 8 + ico.Data(j + 5, i).Color * 4 + _
                               ico.Data(j + 6, i).Color * 2 + ico.Data(j + 7, i).Color
@@ -421,7 +420,7 @@ Public Class MultiIconWriter
 
                         m += 1
                         '最後まで書き込みが終わったら次の行へ
-                        If m = ico.Width \ 8 Then
+                        If m = (ico.Width + 7) \ 8 Then
                             k += 1
                             m = 0
                         End If
@@ -443,7 +442,7 @@ Public Class MultiIconWriter
 
                         m += 1
                         '最後まで書き込みが終わったら次の行へ
-                        If m = ico.Width \ 2 Then
+                        If m = (ico.Width + 1) \ 2 Then
                             k += 1
                             m = 0
                         End If
@@ -522,8 +521,8 @@ Public Class MultiIconWriter
         For i = ico.Height - 1 To 0 Step -1
             For j = 0 To ico.Width - 1 Step 8
                 ' Trans is 1 and Normal is 0, so each transparent pixel sets its bit in the AND
-                ' mask. This also packs eight pixels per byte, so the width must be a multiple of
-                ' 8.
+                ' mask. This also packs eight pixels per byte; the columns past the width are
+                ' Normal.
                 col = ico.Data(j, i).clType * 128 + ico.Data(j + 1, i).clType * 64 + ico.Data(j + 2, i).clType * 32 + _
                       ico.Data(j + 3, i).clType * 16 + ico.Data(j + 4, i).clType * 8 + ico.Data(j + 5, i).clType * 4 + _
                       ico.Data(j + 6, i).clType * 2 + ico.Data(j + 7, i).clType
@@ -534,7 +533,7 @@ Public Class MultiIconWriter
 
                 m += 1
                 '最後まで書き込みが終わったら次の行へ
-                If m = ico.Width \ 8 Then
+                If m = (ico.Width + 7) \ 8 Then
                     k += 1
                     m = 0
                 End If
@@ -632,15 +631,19 @@ Public Class MultiIconWriter
                             ico.Data(i, j).Color = col.ToArgb()
                         Case ICONTYPE.Col_FULL
                             ico.Data(i, j).Color = col.B * 256 * 256 + col.G * 256 + col.R
-                        Case ICONTYPE.Col_256
+                        Case ICONTYPE.Col_2, ICONTYPE.Col_16, ICONTYPE.Col_256
                             ' Alpha is forced to 255 so colours that differ only in alpha share
                             ' one palette index. Indexes are handed out in the order colours are
-                            ' first seen.
+                            ' first seen; once the palette is full, the nearest colour's index is used.
                             r = Drawing.Color.FromArgb(255, col.R, col.G, col.B)
-                            If Not colList.ContainsKey(r) Then
-                                colList.Add(r, colList.Count)
+                            If colList.ContainsKey(r) Then
+                                cnt = colList(r)
+                            ElseIf colList.Count < ico.Pal.Length Then
+                                cnt = colList.Count
+                                colList.Add(r, cnt)
+                            Else
+                                cnt = NearestPaletteIndex(colList, r)
                             End If
-                            cnt = colList(r)
                             ico.Data(i, j).Color = cnt
                     End Select
 
@@ -653,7 +656,7 @@ Public Class MultiIconWriter
         End Using
 
         Select Case type
-            Case ICONTYPE.Col_256
+            Case ICONTYPE.Col_2, ICONTYPE.Col_16, ICONTYPE.Col_256
                 Dim qSort As SortedList
                 qSort = New SortedList()
                 Dim e As IEnumerator = colList.GetEnumerator
@@ -678,7 +681,7 @@ Public Class MultiIconWriter
                     ico.Pal(palIndex).B = c.B
                     palIndex += 1
 
-                    ' The palette holds at most 256 entries; any colours past that get no slot.
+                    ' colList never holds more colours than the palette has slots.
                     If palIndex >= ico.Pal.Length Then
                         Exit Do
                     End If
@@ -688,6 +691,22 @@ Public Class MultiIconWriter
 
         colIcon.Add(ico)
     End Sub
+
+    '------------------------------------------------------------
+    'パレットに登録済みの色のうち、最も近い色の番号を返します
+    '------------------------------------------------------------
+    Private Function NearestPaletteIndex(ByVal colList As Hashtable, ByVal col As Color) As Integer
+        Dim intMin As Integer = Integer.MaxValue
+        Dim intDistance As Integer
+        For Each cur As DictionaryEntry In colList
+            Dim c As Color = cur.Key
+            intDistance = (CInt(c.R) - col.R) ^ 2 + (CInt(c.G) - col.G) ^ 2 + (CInt(c.B) - col.B) ^ 2
+            If intDistance < intMin Then
+                intMin = intDistance
+                NearestPaletteIndex = cur.Value
+            End If
+        Next
+    End Function
 
     Public Property FineThumbnail() As Boolean
         Get
@@ -731,8 +750,8 @@ Public Class MultiIconWriter
             icoHd.idCount += 1
         End If
 
-        'オフセットを計算する
-        entryPos = Len(icoHd) + Len(icoEntry) * (colIconEntry.Count)
+        'オフセットを計算する（PNG のエントリーも含める）
+        entryPos = Len(icoHd) + Len(icoEntry) * icoHd.idCount
 
         If blnFineThumbnail Then
             ' When FineThumbnail is True, a 17-byte gap is added after the directory and after
