@@ -16,6 +16,8 @@ Public Class DecreaseColor
         For i As Integer = conMinLevel To conMaxLevel
             Dim colornumber As Integer
 
+            ' 色が多すぎた前の段の画像は捨てる
+            If ToColor256 IsNot Nothing Then ToColor256.Dispose()
             ToColor256 = DecreaseColorInLevel(full, i, colornumber)
 
             If (colornumber < conMaxColor) Then

@@ -42,6 +42,13 @@ Public Class IconBuilder
     ''' </summary>
     Sub Build(ByRef project As Project)
         Me.myProject = project
+        ' 前のビルドの取り消しとイントロダクション用の画像を持ち越さない
+        blnCancel = False
+        colPixel16Images = Nothing
+        colPixel24Images = Nothing
+        colPixel32Images = Nothing
+        colPixel48Images = Nothing
+        colPixelVistaImages = Nothing
         myThread = New Threading.Thread(AddressOf executeBuild)
         myThread.Name = "IconBuild"
         myThread.Start()
@@ -106,6 +113,11 @@ Public Class IconBuilder
                 ' CreateDirectory does nothing when the folder already exists.
                 Directory.CreateDirectory(Me.strBuildFolder)
             Catch ex As Exception
+                ' フォルダーを作れなければ、ビルドせずにエラーとして終える
+                Result.AddError(Me.myProject, "ビルドフォルダーを作成できません(" & ex.Message & ")")
+                Result.BuildError = True
+                RaiseEvent Done()
+                Exit Sub
             End Try
 
             ' バリエーションのレベルごとにキーをまとめる
@@ -244,6 +256,7 @@ Public Class IconBuilder
                 checkImageResource(lr.Pixel24Image)
                 checkImageResource(lr.Pixel32Image)
                 checkImageResource(lr.Pixel48Image)
+                checkImageResource(lr.PixelVistaImage)
             Next
         Next
         If intLayerCount = 0 Then
@@ -300,7 +313,7 @@ Public Class IconBuilder
                 Try
                     ' Thread.Abort raises ThreadAbortException in the worker. The catch blocks
                     ' there rethrow it, so Done is not raised after a cancel. Later calls do
-                    ' nothing.
+                    ' nothing until the next Build.
                     Me.myThread.Abort()
                 Catch ex As Exception
                 End Try

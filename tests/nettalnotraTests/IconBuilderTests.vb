@@ -86,6 +86,59 @@ Public Class IconBuilderTests
         Thread.Sleep(1000)
         Assert.Equal(intCount, Directory.GetFiles(strFolder & "build0").Length)
         Assert.True(intCount < 256)
+
+        ' 同じビルダーでもう一度ビルドしても、取り消しが効く
+        prj.IsRebuild = True
+        builder.Build(prj)
+        Thread.Sleep(300)
+        builder.Cancel()
+        Assert.False(done.WaitOne(3000))
+        intCount = Directory.GetFiles(strFolder & "build0").Length
+        Thread.Sleep(1000)
+        Assert.Equal(intCount, Directory.GetFiles(strFolder & "build0").Length)
+    End Sub
+
+    <Fact>
+    Public Sub ASecondBuildIntroducesOnlyItsOwnIcons()
+        Dim prj As Project = MakeProject(1, New String() {"Red", "Blue"})
+        prj.PngIntroduction = True
+        Dim builder As New IconBuilder()
+        Dim done As New AutoResetEvent(False)
+        AddHandler builder.Done, Sub() done.Set()
+        For intBuild As Integer = 1 To 2
+            prj.IsRebuild = True
+            builder.Build(prj)
+            Assert.True(done.WaitOne(60000))
+        Next
+        ' 2 個のアイコンは左の 2 枠だけに並ぶ
+        Using bmp As New Bitmap(strFolder & "build0" & Path.DirectorySeparatorChar & "Introduction Pixel16.png")
+            Assert.Equal(255, bmp.GetPixel(16 + 8, 8).A)
+            Assert.Equal(0, bmp.GetPixel(2 * 16 + 8, 8).A)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ABuildThatCannotGoOnEndsWithAnError()
+        ' 256 px の画像の色変換の値が数でない
+        Dim prj As Project = MakeProject(1, New String() {"Red"})
+        Dim lr As LayerResource = CType(CType(prj.Layers(0), Layer).LayerResources(0), LayerResource)
+        lr.PixelVistaImage.FileName = "green.png"
+        lr.PixelVistaImage.ColorChange = "True"
+        lr.PixelVistaImage.RedPercent = "赤"
+        Dim builder As New IconBuilder()
+        Dim done As New AutoResetEvent(False)
+        AddHandler builder.Done, Sub() done.Set()
+        builder.Build(prj)
+        Assert.True(done.WaitOne(60000))
+        Assert.True(builder.Result.BuildError)
+
+        ' ビルドフォルダーの名前のファイルがあって、フォルダーを作れない
+        lr.PixelVistaImage.ColorChange = "False"
+        File.WriteAllText(strFolder & "build0", "")
+        builder.Build(prj)
+        Assert.True(done.WaitOne(60000))
+        Assert.True(builder.Result.BuildError)
+        Assert.Equal(1, builder.Result.Errors.Count)
     End Sub
 
     <Fact>
