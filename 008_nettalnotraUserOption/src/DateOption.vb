@@ -55,6 +55,9 @@ Public Class DateOption
       End With
       blnValueChanged = False
     Catch ex As Exception
+      ' The default is assigned directly and marked changed so that SaveSetting writes it.
+      dateValue = dateDefault
+      blnValueChanged = True
 
       If ErrorOverwrite = True Then
         Me.SaveSetting()

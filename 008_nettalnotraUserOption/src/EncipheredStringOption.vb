@@ -47,6 +47,8 @@ Public NotInheritable Class EncipheredStringOption
       blnValueChanged = False
     Catch ex As Exception
       strValue = strDefault
+      ' Marked changed so that SaveSetting writes the default.
+      blnValueChanged = True
       If ErrorOverwrite = True Then
         Me.SaveSetting()
         blnRes = True

@@ -83,10 +83,13 @@ Public Class CurrentUserApplicationSection
   ''' </summary>
   Protected Overrides Sub refreshRegistryKey()
     Dim regKey As RegistryKey = Registry.CurrentUser
-    regKey = regKey.CreateSubKey("Software")
-    regKey = regKey.CreateSubKey(strCompany)
-    regKey = regKey.CreateSubKey(strProduct)
-    myRegistryKey = regKey.CreateSubKey(strSection)
+    ' 前のセクションのキーと、途中の階層のキーは閉じる
+    If myRegistryKey IsNot Nothing Then myRegistryKey.Close()
+    Using regSoftware As RegistryKey = regKey.CreateSubKey("Software"), _
+          regCompany As RegistryKey = regSoftware.CreateSubKey(strCompany), _
+          regProduct As RegistryKey = regCompany.CreateSubKey(strProduct)
+      myRegistryKey = regProduct.CreateSubKey(strSection)
+    End Using
   End Sub
 
 End Class

@@ -39,6 +39,8 @@ Public Class StringOption
     Catch ex As Exception
 
       strValue = strDefault
+      ' Marked changed so that SaveSetting writes the default.
+      blnValueChanged = True
 
       If ErrorOverwrite = True Then
         Me.SaveSetting()

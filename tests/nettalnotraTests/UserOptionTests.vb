@@ -61,6 +61,22 @@ Public Class UserOptionTests
         Assert.Equal(7, New IntegerOption(sec, "Int", 0, 100, 7).Value)
         Assert.Equal("7", sec.ReadKeyValue("Int", ""))
         Assert.Equal(New Rectangle(1, 2, 30, 40), New WindowBoundsOption(sec, "Bounds", New Rectangle(1, 2, 30, 40)).Value)
+
+        ' 読めない日付と暗号文も既定値に戻り、書き直される
+        sec.WriteKeyValue("Date_MONTH", "13")
+        Assert.Equal(New Date(2000, 1, 1), New DateOption(sec, "Date", New Date(2000, 1, 1)).Value)
+        Assert.Equal("1", sec.ReadKeyValue("Date_MONTH", ""))
+        sec.WriteKeyValue("Enc", "読めない")
+        Assert.Equal("secret0", New EncipheredStringOption(sec, "Enc", "key12345", "iv123456", "secret0").Value)
+        Assert.NotEqual("読めない", sec.ReadKeyValue("Enc", ""))
+    End Sub
+
+    <Fact>
+    Public Sub TheMainFormsDefaultBoundsAreCentred()
+        Dim opt As New net.talnotra.MyDocumentCreator.UserOption.WindowBoundsOption( _
+            New net.talnotra.MyDocumentCreator.UserOption.VBApplicationSection(NewProduct(), "Window"), "MainForm", New Size(100, 80))
+        Dim sizeScreen As Size = Screen.PrimaryScreen.Bounds.Size
+        Assert.Equal(New Rectangle((sizeScreen.Width - 100) \ 2, (sizeScreen.Height - 80) \ 2, 100, 80), opt.Value)
     End Sub
 
 End Class

@@ -258,10 +258,13 @@ Public Class CurrentUserApplicationSection : Inherits RegistryApplicationSection
 
 		' CreateSubKey opens each level if it exists and creates it otherwise. With write access,
 		' the path Software\company\product\section always exists after this runs.
-		regKey = regKey.CreateSubKey("Software")
-		regKey = regKey.CreateSubKey(Me.strCompany)
-		regKey = regKey.CreateSubKey(Me.strProduct)
-		myRegistryKey = regKey.CreateSubKey(Me.strSection)
+		' 前のセクションのキーと、途中の階層のキーは閉じる
+		If myRegistryKey IsNot Nothing Then myRegistryKey.Close()
+		Using regSoftware As RegistryKey = regKey.CreateSubKey("Software"), _
+			  regCompany As RegistryKey = regSoftware.CreateSubKey(Me.strCompany), _
+			  regProduct As RegistryKey = regCompany.CreateSubKey(Me.strProduct)
+			myRegistryKey = regProduct.CreateSubKey(Me.strSection)
+		End Using
 
 	End Sub
 
@@ -301,10 +304,13 @@ Public Class LocalMachineApplicationSection : Inherits RegistryApplicationSectio
 		' Under the local machine hive, opening or creating these keys for writing usually needs
 		' administrative rights. Without them CreateSubKey throws, and the constructor fails with
 		' it.
-		regKey = regKey.CreateSubKey("Software")
-		regKey = regKey.CreateSubKey(Me.strCompany)
-		regKey = regKey.CreateSubKey(Me.strProduct)
-		myRegistryKey = regKey.CreateSubKey(Me.strSection)
+		' 前のセクションのキーと、途中の階層のキーは閉じる
+		If myRegistryKey IsNot Nothing Then myRegistryKey.Close()
+		Using regSoftware As RegistryKey = regKey.CreateSubKey("Software"), _
+			  regCompany As RegistryKey = regSoftware.CreateSubKey(Me.strCompany), _
+			  regProduct As RegistryKey = regCompany.CreateSubKey(Me.strProduct)
+			myRegistryKey = regProduct.CreateSubKey(Me.strSection)
+		End Using
 
 	End Sub
 

@@ -66,8 +66,9 @@ Namespace UserOption
                        Optional ByVal WriteInValueChangedOnly As Boolean = True)
             MyBase.New(appsec, key)
             Me.WriteInValueChangedOnly = WriteInValueChangedOnly
-            Me.DefaultIsCenter = True
+            ' DefaultSize turns centring off, so centring is turned on after it.
             Me.DefaultSize = defaultSize
+            Me.DefaultIsCenter = True
             Me.LoadSetting()
         End Sub
 
@@ -99,8 +100,9 @@ Namespace UserOption
                 Case LIMITWAY.MAX
                     Me.MaximumSize = MiniOrMax
             End Select
-            Me.DefaultIsCenter = True
+            ' DefaultSize turns centring off, so centring is turned on after it.
             Me.DefaultSize = defaultSize
+            Me.DefaultIsCenter = True
             Me.LoadSetting()
         End Sub
 
@@ -124,8 +126,9 @@ Namespace UserOption
             Me.WriteInValueChangedOnly = WriteInValueChangedOnly
             Me.MinimumSize = mini
             Me.MaximumSize = max
-            Me.DefaultIsCenter = True
+            ' DefaultSize turns centring off, so centring is turned on after it.
             Me.DefaultSize = defaultSize
+            Me.DefaultIsCenter = True
             Me.LoadSetting()
         End Sub
 
