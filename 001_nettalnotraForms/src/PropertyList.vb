@@ -633,8 +633,8 @@ setvalueend:
                 End If
 
                 Dim itm As Object = Me.colViewItem.Item(iLi + Me.intViewIndex)
-                If TypeOf itm Is PropertyItem Then
-                    Dim pi As PropertyItem = CType(itm, PropertyItem)
+                If TypeOf itm Is IPropertyItem Then
+                    Dim pi As IPropertyItem = CType(itm, IPropertyItem)
                     '項目名(左寄)
                     Dim rctN As RectangleF
                     If Me.blnCategtoryClass Then
@@ -716,7 +716,7 @@ setvalueend:
     ''' </summary>
     Protected Overridable Function GetMouseOnIndex(ByVal y As Integer) As Integer
         Dim res As Integer
-        Dim lnNumber As Integer = y \ Me.intLineHeight
+        Dim lnNumber As Integer = (y - 1) \ Me.intLineHeight
         res = Me.intViewIndex + lnNumber
         If res > Me.colViewItem.Count - 1 Then
             res = -1
@@ -1002,10 +1002,6 @@ setvalueend:
             Dim wkP As Integer = (Me.Height - 2) \ intLineHeight
             If intViewIndex + wkP <= intSelectedIndex Then
                 intViewIndex = intSelectedIndex - wkP + 1
-                If CType(Me.Height - 2, Integer) Mod Me.intLineHeight = 0 Then
-                    intViewIndex -= 1
-                    'ロストグリフ対策
-                End If
             End If
         End If
     End Sub
@@ -1056,10 +1052,10 @@ setvalueend:
         If Me.itemEdit Is Nothing = False Then
             Select Case itemEdit.ValueType
                 Case IPropertyItem.PropertyValueType.StringWithDialog
-                    Dim strv As String
+                    Dim strv As String = Me.txtEdit.Text
                     Dim blnCancel As Boolean = False
-                    ' The handler fills value by reference. Unless it sets cancel, value replaces
-                    ' the text box contents, and the item itself changes only when the edit is
+                    ' The handler fills value by reference, starting from the text box contents.
+                    ' Unless it sets cancel, value replaces the text box contents, and the item itself changes only when the edit is
                     ' committed.
                     RaiseEvent ShowDialog(Me, Me.itemEdit, strv, blnCancel)
                     If Not blnCancel Then Me.txtEdit.Text = strv

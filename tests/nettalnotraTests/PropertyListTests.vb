@@ -27,7 +27,7 @@ Public Class PropertyListTests
     <Fact>
     Public Sub EditsItemsByCategoryAndRaisesItsEvents()
         Dim itemText As New PropertyItem("Text", "a")
-        Dim itemFile As New PropertyItem("File", "", "", IPropertyItem.PropertyValueType.StringWithDialog)
+        Dim itemFile As New PropertyItem("File", "C:\old.png", "", IPropertyItem.PropertyValueType.StringWithDialog)
         Dim itemBool As New PropertyItem("Bool", "False", "", IPropertyItem.PropertyValueType.EnumSelect, New ArrayList(New String() {"False", "True"}))
         Dim itemColor As New PropertyItem("Color", "#ff8000", "", IPropertyItem.PropertyValueType.ColorPreviewDialog)
         Assert.Equal("#FF8000", itemColor.Value)
@@ -46,6 +46,11 @@ Public Class PropertyListTests
             Dim selected As Object = Nothing
             AddHandler lst.ValueChanged, Sub(sender, item) colChanged.Add(item.Name & "=" & item.Value)
             AddHandler lst.SelectIndexChanged, Sub(sender, item) selected = item
+            ' ハンドラーのないダイアログボタンは値を消さない
+            lst.SelectRow("File")
+            lst.ClickDialogButton()
+            lst.Type(lst.Controls("txtEdit").Text)
+            Assert.Equal("C:\old.png", itemFile.Value)
             AddHandler lst.ShowDialog, Sub(sender As Object, item As IPropertyItem, ByRef value As String, ByRef cancel As Boolean) value = "C:\icon.png"
 
             lst.SelectRow("Text")
@@ -63,6 +68,29 @@ Public Class PropertyListTests
             lst.Type("Blue")
 
             Assert.Equal(New String() {"Text=b", "File=C:\icon.png", "Bool=True", "Color=Blue"}, colChanged.ToArray())
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub EndKeepsTheLastRowInViewWhenTheRowsFitExactly(ByVal blnMyDocumentCreator As Boolean)
+        Using frm As New Form()
+            Dim lst As Object
+            If blnMyDocumentCreator Then lst = New net.talnotra.MyDocumentCreator.Forms.PropertyList() Else lst = New PropertyList()
+            frm.Controls.Add(lst)
+            For i As Integer = 1 To 10
+                If blnMyDocumentCreator Then lst.Add(New net.talnotra.MyDocumentCreator.Forms.PropertyItem("Item" & i, "v")) Else lst.Add(New PropertyItem("Item" & i, "v"))
+            Next
+            frm.Show()
+            lst.Refresh()
+            Dim typ As Type = lst.GetType()
+            Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Dim intLineHeight As Integer = CInt(typ.GetField("intLineHeight", flags).GetValue(lst))
+            lst.Height = 2 + 5 * intLineHeight
+            GetType(Control).GetMethod("OnKeyDown", flags).Invoke(lst, New Object() {New KeyEventArgs(Keys.End)})
+            Dim intRow As Integer = CInt(typ.GetField("intSelectedIndex", flags).GetValue(lst)) - CInt(typ.GetField("intViewIndex", flags).GetValue(lst))
+            Assert.Equal(4, intRow)
         End Using
     End Sub
 

@@ -668,11 +668,11 @@ Public Class PropertyList
             End If
 
             Dim obj As Object = colViewItem.Item(i + intViewIndex)
-            ' Only the PropertyItem class is drawn as an item row. Any other object takes the
-            ' heading branch below.
-            If TypeOf obj Is PropertyItem Then
+            ' Any IPropertyItem is drawn as an item row. Any other object takes the heading branch
+            ' below.
+            If TypeOf obj Is IPropertyItem Then
 
-                Dim item As PropertyItem = CType(obj, PropertyItem)
+                Dim item As IPropertyItem = CType(obj, IPropertyItem)
 
 
                 ' 項目
@@ -769,12 +769,12 @@ Public Class PropertyList
     End Sub
 
     ''' <summary>
-    ''' This maps a y position to a view row. For example, with a line height of 18, y = 40 and a
-    ''' top index of 5, it returns 5 + 2 = 7. It returns -1 past the last row.
+    ''' This maps a y position to a view row; rows start at y = 1. For example, with a line height
+    ''' of 18, y = 40 and a top index of 5, it returns 5 + 2 = 7. It returns -1 past the last row.
     ''' </summary>
     Protected Overridable Function GetMouseOnIndex(ByVal y As Integer) As Integer
         Dim intIndex As Integer
-        Dim intViewRange As Integer = y \ intLineHeight
+        Dim intViewRange As Integer = (y - 1) \ intLineHeight
 
         intIndex = intViewIndex + intViewRange
 
@@ -1054,7 +1054,6 @@ Public Class PropertyList
             Dim intRowCount As Integer = (Me.Height - 2) \ intLineHeight
             If intViewIndex + intRowCount <= intSelectedIndex Then
                 intViewIndex = intSelectedIndex - intRowCount + 1
-                If ((Me.Height - 2) Mod intLineHeight) = 0 Then intViewIndex -= 1
             End If
         End If
     End Sub
@@ -1119,7 +1118,8 @@ Public Class PropertyList
 
     Protected Overridable Sub btnDialog_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDialog.Click
         If itemEdit Is Nothing Then Return
-        Dim strValue As String
+        ' ハンドラーが値を入れなければ、今の文字列のまま
+        Dim strValue As String = txtEdit.Text
         With itemEdit
             Select Case .ValueType
                 Case IPropertyItem.PropertyValueType.StringWithDialog
