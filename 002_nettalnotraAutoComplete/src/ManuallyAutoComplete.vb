@@ -135,8 +135,11 @@ Public Class ManuallyAutoComplete
     Protected Sub setListSource()
         ' convert custom list
         Dim customList As String()
+        ' The list is read again on every Apply.
+        blnListCustom = Not (colListCustom Is Nothing)
         If blnListCustom Then
-            ' Sized to the full count. String items are packed from index 0.
+            ' Sized to the full count. String items are packed from index 0, and the array is
+            ' then cut to them.
             ReDim customList(colListCustom.Count - 1)
             Dim i As Integer = 0
             Dim item
@@ -146,8 +149,8 @@ Public Class ManuallyAutoComplete
                     i = i + 1
                 End If
             Next item
-            ' A list with no String items clears the custom flag. The flag stays off until
-            ' SetListCustom is called again, even if strings are added to the list later.
+            ReDim Preserve customList(i - 1)
+            ' A list with no String items clears the custom flag for this Apply.
             If i = 0 Then
                 blnListCustom = False
             End If

@@ -35,4 +35,32 @@ Public Class AutoCompleteTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Apply が Windows で渡す候補の元（setListSource の結果）を取り出すためのサブクラス。
+    ''' </summary>
+    Private Class TestAutoComplete
+        Inherits net.talnotra.MyDocumentCreator.AutoComplete.ManuallyAutoComplete
+
+        Public Sub New()
+            MyBase.New(IntPtr.Zero)
+        End Sub
+
+        Public Function CustomStrings() As String()
+            setListSource()
+            Dim custom = TryCast(objListSource, net.talnotra.MyDocumentCreator.AutoComplete.SourceCustomList)
+            Return If(custom Is Nothing, Nothing, custom.strStringList)
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub TheCustomListOffersOnlyItsCurrentStrings()
+        Dim auto As New TestAutoComplete()
+        Dim list As New ArrayList()
+        auto.SetListCustom(list)
+        Assert.Null(auto.CustomStrings())
+        ' 空のリストに後から足した文字列も、文字列でない項目を除いて渡る
+        list.AddRange(New Object() {"Red", 1, "Blue"})
+        Assert.Equal(New String() {"Red", "Blue"}, auto.CustomStrings())
+    End Sub
+
 End Class

@@ -160,9 +160,12 @@ Namespace AutoComplete
             Dim count As Integer
             Dim strCustom() As String
 
+            ' リストの中身は Apply のたびに読み直す
+            blnListCustom = colListCustom IsNot Nothing
             If blnListCustom = True Then
                 ' The array is sized to the whole ArrayList. Non-String entries are skipped and do
-                ' not advance i, so 4 items with one Integer fill only slots 0 to 2.
+                ' not advance i, so 4 items with one Integer fill only slots 0 to 2, and the
+                ' array is then cut to those slots.
                 ReDim strCustom(colListCustom.Count - 1)
 
                 Dim i As Integer = 0
@@ -172,6 +175,7 @@ Namespace AutoComplete
                         i = i + 1
                     End If
                 Next
+                ReDim Preserve strCustom(i - 1)
                 ' A list that holds no strings at all counts as no custom source.
                 If i = 0 Then
                     ' 個々の実体が存在しない
