@@ -22,4 +22,25 @@ Public Class ThemeControlTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ControlsWithAnImageListButNoImageIndexStillPaint()
+        Using imgs As New ImageList(), frm As New Form()
+            imgs.Images.Add(New Bitmap(16, 16))
+            Dim ctls() As Control = {New ThemeButton(), New ThemeCheckBox(), _
+                New net.talnotra.MyDocumentCreator.ThemeControl.ThemeButton(), New net.talnotra.MyDocumentCreator.ThemeControl.ThemeCheckBox(), _
+                New net.talnotra.MyDocumentCreator.ThemeControl.ThemeLabel(), New net.talnotra.MyDocumentCreator.ThemeControl.ThemeRadioButton()}
+            For Each ctl As Object In ctls
+                ctl.ImageList = imgs
+                ctl.Text = "画像なし"
+                frm.Controls.Add(ctl)
+            Next
+            frm.Show()
+            For Each ctl As Control In ctls
+                Using bmp As New Bitmap(ctl.Width, ctl.Height)
+                    ctl.DrawToBitmap(bmp, New Rectangle(0, 0, ctl.Width, ctl.Height))
+                End Using
+            Next
+        End Using
+    End Sub
+
 End Class

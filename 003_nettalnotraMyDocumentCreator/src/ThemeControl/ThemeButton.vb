@@ -193,7 +193,7 @@ Namespace ThemeControl
             ' conversion.
             If Not Me.Image Is Nothing Then
                 image = CType(Me.Image, Bitmap)
-            ElseIf Not Me.ImageList Is Nothing Then
+            ElseIf Not Me.ImageList Is Nothing AndAlso Me.ImageIndex >= 0 Then
                 image = CType(Me.ImageList.Images(Me.ImageIndex), Bitmap)
             End If
 

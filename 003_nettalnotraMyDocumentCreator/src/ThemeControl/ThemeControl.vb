@@ -187,7 +187,7 @@ Namespace ThemeControl
             ' Image takes priority over ImageList; with neither, no image is passed.
             If Not Me.Image Is Nothing Then
                 Theimagx = CType(Me.Image, Bitmap)
-            ElseIf Not Me.ImageList Is Nothing Then
+            ElseIf Not Me.ImageList Is Nothing AndAlso Me.ImageIndex >= 0 Then
                 'ImageListがある
                 Theimagx = CType(Me.ImageList.Images(Me.ImageIndex), Bitmap)
             End If

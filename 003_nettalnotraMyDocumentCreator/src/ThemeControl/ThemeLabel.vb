@@ -74,7 +74,7 @@ Namespace ThemeControl
         ' Image takes precedence. ImageList is consulted only when Image is Nothing.
         If Me.Image Is Nothing = False Then
             myBitmap = Me.Image
-        ElseIf Me.ImageList Is Nothing = False Then
+        ElseIf Me.ImageList Is Nothing = False AndAlso Me.ImageIndex >= 0 Then
             myBitmap = Me.ImageList.Images(Me.ImageIndex)
         End If
         ' The image is drawn before the text, so the text lands on top. When neither source is

@@ -47,7 +47,7 @@ Namespace ThemeControl
         ' Reached only on the transparent themed path. Image takes precedence over ImageList.
         If Me.Image Is Nothing = False Then
             myBitmap = Me.Image
-        ElseIf Me.ImageList Is Nothing = False Then
+        ElseIf Me.ImageList Is Nothing = False AndAlso Me.ImageIndex >= 0 Then
             myBitmap = Me.ImageList.Images(Me.ImageIndex)
         End If
         If Not myBitmap Is Nothing Then

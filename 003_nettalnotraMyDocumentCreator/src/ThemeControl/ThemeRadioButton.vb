@@ -247,7 +247,7 @@ Namespace ThemeControl
         Dim myBitmap As Bitmap = Nothing
         If Me.Image Is Nothing = False Then
             myBitmap = Me.Image
-        ElseIf Me.ImageList Is Nothing = False Then
+        ElseIf Me.ImageList Is Nothing = False AndAlso Me.ImageIndex >= 0 Then
             ' Image takes precedence over ImageList. myBitmap can stay Nothing, and it is passed
             ' on as Nothing.
             myBitmap = Me.ImageList.Images(Me.ImageIndex)
