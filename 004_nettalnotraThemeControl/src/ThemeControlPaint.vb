@@ -982,7 +982,7 @@ Public Class ThemeControlPaint
             Case RadioButtonState.UnCheckedPressed, _
                     RadioButtonState.CheckedPressed
                 butst = Windows.Forms.ButtonState.Pushed
-            Case RadioButtonState.UnCheckedDisabled
+            Case RadioButtonState.UnCheckedDisabled, RadioButtonState.CheckedDisabled
                 butst = Windows.Forms.ButtonState.Inactive
             Case Else
                 butst = Windows.Forms.ButtonState.Normal
@@ -1158,6 +1158,7 @@ Public Class ThemeControlPaint
                     CheckBoxState.MixedPressed
                 butst = Windows.Forms.ButtonState.Pushed
             Case CheckBoxState.UnCheckedDisabled, _
+                    CheckBoxState.CheckedDisabled, _
                     CheckBoxState.MixedDisabled
                 butst = Windows.Forms.ButtonState.Inactive
             Case Else

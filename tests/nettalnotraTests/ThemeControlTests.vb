@@ -22,6 +22,49 @@ Public Class ThemeControlTests
         End Using
     End Sub
 
+    Private Shared Function Drawn(ByVal draw As Action(Of Graphics)) As Bitmap
+        Dim bmp As New Bitmap(200, 60)
+        Using g As Graphics = Graphics.FromImage(bmp)
+            g.Clear(Color.White)
+            draw(g)
+        End Using
+        Return bmp
+    End Function
+
+    <Fact>
+    Public Sub ClassicGlyphsShowCheckedAndDisabledTogether()
+        ' 状態の値: 5 = CheckedNormal、8 = CheckedDisabled（003 と 004 で同じ）
+        For Each paint As Object In New Object() {New ThemeControlPaint(), New net.talnotra.MyDocumentCreator.ThemeControl.ThemeControlPaint()}
+            For Each strMethod As String In New String() {"DrawClassicCheckBox", "DrawClassicRadioButton"}
+                Dim bmpNormal As Bitmap = Drawn(Sub(g) CallByName(paint, strMethod, CallType.Method, g, New Rectangle(0, 0, 20, 20), 5))
+                Dim bmpDisabled As Bitmap = Drawn(Sub(g) CallByName(paint, strMethod, CallType.Method, g, New Rectangle(0, 0, 20, 20), 8))
+                Dim blnDiffers As Boolean = False
+                For x As Integer = 0 To 19
+                    For y As Integer = 0 To 19
+                        If bmpNormal.GetPixel(x, y) <> bmpDisabled.GetPixel(x, y) Then blnDiffers = True
+                    Next
+                Next
+                Assert.True(blnDiffers, strMethod)
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ClassicGroupBoxCaptionIsDrawnInTheGivenFont()
+        Using fnt As New Font(SystemFonts.DefaultFont.FontFamily, 24)
+            Dim paint As New net.talnotra.MyDocumentCreator.ThemeControl.ThemeControlPaint()
+            Dim bmp As Bitmap = Drawn(Sub(g) paint.DrawClassicGroupBox(g, New Rectangle(0, 0, 200, 60), text:="見出し", font:=fnt))
+            ' 大きな文字は上から 20 ピクセルより下にも描かれる
+            Dim blnLow As Boolean = False
+            For x As Integer = 10 To 150
+                For y As Integer = 20 To 35
+                    If bmp.GetPixel(x, y).GetBrightness() < 0.5 Then blnLow = True
+                Next
+            Next
+            Assert.True(blnLow)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ControlsWithAnImageListButNoImageIndexStillPaint()
         Using imgs As New ImageList(), frm As New Form()

@@ -710,7 +710,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         Select Case state
             Case RadioButtonState.UnCheckedPressed, RadioButtonState.CheckedPressed
                 classicState = System.Windows.Forms.ButtonState.Pushed
-            Case RadioButtonState.UnCheckedDisabled
+            Case RadioButtonState.UnCheckedDisabled, RadioButtonState.CheckedDisabled
                 classicState = System.Windows.Forms.ButtonState.Inactive
             Case Else
                 classicState = System.Windows.Forms.ButtonState.Normal
@@ -797,7 +797,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         Select Case state
             Case CheckBoxState.UnCheckedPressed, CheckBoxState.CheckedPressed, CheckBoxState.MixedPressed
                 classicState = System.Windows.Forms.ButtonState.Pushed
-            Case CheckBoxState.UnCheckedDisabled, CheckBoxState.MixedDisabled
+            Case CheckBoxState.UnCheckedDisabled, CheckBoxState.CheckedDisabled, CheckBoxState.MixedDisabled
                 classicState = System.Windows.Forms.ButtonState.Inactive
             Case Else
                 classicState = System.Windows.Forms.ButtonState.Normal
@@ -944,9 +944,9 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         If state = GroupBoxState.Disabled Then
             ' The light copy offset by one pixel, under the GrayText copy, gives the embossed
             ' disabled look.
-            g.DrawString(text, Me.Font, New SolidBrush(SystemColors.ControlLightLight), New RectangleF(textBounds.X + 1, textBounds.Y + 1, textBounds.Width, textBounds.Height), sf)
+            g.DrawString(text, font, New SolidBrush(SystemColors.ControlLightLight), New RectangleF(textBounds.X + 1, textBounds.Y + 1, textBounds.Width, textBounds.Height), sf)
         End If
-        g.DrawString(text, Me.Font, New SolidBrush(textColor), New RectangleF(textBounds.X, textBounds.Y, textBounds.Width, textBounds.Height), sf)
+        g.DrawString(text, font, New SolidBrush(textColor), New RectangleF(textBounds.X, textBounds.Y, textBounds.Width, textBounds.Height), sf)
         g.Clip = oreg
     End Sub
 #End Region
