@@ -163,7 +163,7 @@ Public Class ThemeButton
         End If
 
         ' Restricts drawing to the invalidated rectangle.
-        pevent.Graphics.Clip = New Region(pevent.ClipRectangle)
+        pevent.Graphics.SetClip(pevent.ClipRectangle)
 
         myThemePaint.DrawButton(pevent.Graphics, New Rectangle(0, 0, _
             Me.Width, Me.Height), buttonstate, Me.Focused, Me.Text, Me.Font, _

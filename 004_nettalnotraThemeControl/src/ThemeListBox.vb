@@ -15,6 +15,9 @@ Public Class ThemeListBox
     <DllImport("user32.dll")> _
     Private Shared Function GetWindowDC(ByVal hWnd As IntPtr) As IntPtr
     End Function
+    <DllImport("user32.dll")> _
+    Private Shared Function ReleaseDC(ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As Integer
+    End Function
 #End Region
     Private Const WM_NCPAINT As Integer = &H85
     Private WithEvents myThemePaint As New ThemeControlPaint
@@ -26,8 +29,12 @@ Public Class ThemeListBox
 
         If myThemePaint.ThemeSupported Then
             If m.Msg = WM_NCPAINT Then
-                Dim g As Graphics = Graphics.FromHdc(GetWindowDC(Me.Handle))
+                ' 描き終えたら Graphics とウィンドウの DC を解放する
+                Dim hDC As IntPtr = GetWindowDC(Me.Handle)
+                Dim g As Graphics = Graphics.FromHdc(hDC)
                 DrawListBoxFrame(g)
+                g.Dispose()
+                ReleaseDC(Me.Handle, hDC)
             End If
         End If
     End Sub
@@ -62,7 +69,11 @@ Public Class ThemeListBox
         rgnMain.Union(rectScroll)
         g.Clip = rgnMain
         g.DrawImage(screen, 0, 0, Me.Width, Me.Height)
-        g.Clip = New Region()
+        g.ResetClip()
+        ' 作業用の画像と領域を解放する
+        screenG.Dispose()
+        screen.Dispose()
+        rgnMain.Dispose()
     End Sub
 #End Region
 

@@ -54,7 +54,7 @@ Public Class ThemeToolBar
 
 	Protected Structure NMHDR
 		Public hwndFrom As IntPtr
-		Public idFrom As Int32
+		Public idFrom As IntPtr
 		Public code As Int32
 	End Structure
 #End Region
@@ -62,9 +62,9 @@ Public Class ThemeToolBar
 	Protected Structure NMCUSTOMDRAW
 		Public hdr As NMHDR
 		Public dwDrawStage As Int32
-		Public hdc As Int32
+		Public hdc As IntPtr
 		Public rc As RECT
-		Public dwItemSpec As UInt32
+		Public dwItemSpec As IntPtr
 		Public uItemState As UInt32
 		Public lItemParam As IntPtr
 	End Structure
@@ -121,7 +121,7 @@ Public Class ThemeToolBar
     ''' </summary>
     Protected Structure NMTBCUSTOMDRAW
         Dim nmcd As NMCUSTOMDRAW
-        Dim hbrMonoDither, hbrLines, hpenLines As Integer
+        Dim hbrMonoDither, hbrLines, hpenLines As IntPtr
         Dim clrText, clrMark, clrTextHighlight As Integer
         Dim clrBtnFace, clrBtnHighlight As Integer
         Dim clrHighlightHotTrack As Integer
@@ -389,6 +389,8 @@ Public Class ThemeToolBar
                             ' image itself.
                             ControlPaint.DrawImageDisabled(g, bmpImage, rcIcon.X, rcIcon.Y, Color.Transparent)
                         End If
+                        ' ImageList は描くたびに新しい複製を返すので、ここで解放する
+                        bmpImage.Dispose()
                     End If
 
                     ' 文字表示でしたら

@@ -73,7 +73,7 @@ Public Class ThemeTrackBar
 #Region " NMHDR Structure "
 		Protected Structure NMHDR
 			Dim hwndFrom As IntPtr
-			Dim idFrom As Int32
+			Dim idFrom As IntPtr
 			Dim code As Int32
 		End Structure
 #End Region
@@ -81,9 +81,9 @@ Public Class ThemeTrackBar
 		Protected Structure NMCUSTOMDRAW
 			Public hdr As NMHDR
 			Public dwDrawStage As Int32
-			Public hdc As Int32
+			Public hdc As IntPtr
 			Public rc As RECT
-			Public dwItemSpec As UInt32
+			Public dwItemSpec As IntPtr
 			Public uItemState As UInt32
 			Public lItemParam As IntPtr
 		End Structure
@@ -165,7 +165,7 @@ Public Class ThemeTrackBar
                 Dim rcItem As Rectangle = New Rectangle(New System.Drawing.Point(nmcdTB.rc.left, nmcdTB.rc.top), New Size(nmcdTB.rc.right - nmcdTB.rc.left, nmcdTB.rc.bottom - nmcdTB.rc.top))
                 Dim intState As ThemeXP.UxThemeTRACKBARParts
                 Dim intStyle As ThemeXP.UxThemeTHUMBStates
-                If (nmcdTB.dwItemSpec.Equals(Convert.ToUInt32(CType(TrackBarCustomDraw.TBCD_CHANNEL, Integer)))) Then
+                If (nmcdTB.dwItemSpec.Equals(New IntPtr(CType(TrackBarCustomDraw.TBCD_CHANNEL, Integer)))) Then
                     intState = ThemeXP.UxThemeTRACKBARParts.TKP_TRACK
                     ' トラックバーが垂直の場合は異なるパートを使用する
                     If (Me.Orientation <> Windows.Forms.Orientation.Horizontal) Then intState = ThemeXP.UxThemeTRACKBARParts.TKP_TRACKVERT
@@ -174,7 +174,7 @@ Public Class ThemeTrackBar
                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, intState, 1, g, rcItem)
 
                     overRide = True
-                ElseIf (nmcdTB.dwItemSpec.Equals(Convert.ToUInt32(CType(TrackBarCustomDraw.TBCD_THUMB, Integer)))) Then
+                ElseIf (nmcdTB.dwItemSpec.Equals(New IntPtr(CType(TrackBarCustomDraw.TBCD_THUMB, Integer)))) Then
                     intState = getThumbPartsStyle()
 
                     intStyle = ThemeXP.UxThemeTHUMBStates.TUS_NORMAL
@@ -200,7 +200,7 @@ Public Class ThemeTrackBar
                     stateLast = intStyle
 
                     overRide = True
-                ElseIf (nmcdTB.dwItemSpec.Equals(Convert.ToUInt32(CType(TrackBarCustomDraw.TBCD_TICS, Integer)))) Then
+                ElseIf (nmcdTB.dwItemSpec.Equals(New IntPtr(CType(TrackBarCustomDraw.TBCD_TICS, Integer)))) Then
                 End If
             Catch exp As Exception
             Finally
@@ -244,6 +244,7 @@ Public Class ThemeTrackBar
                 If myThemePaint.ThemeSupported Then
                     Dim g As Graphics = Me.CreateGraphics
                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, CInt(getThumbPartsStyle), CInt(intStyle), g, rectThumb)
+                    g.Dispose()
                 End If
                 stateLast = intStyle
             End If
@@ -297,6 +298,7 @@ Public Class ThemeTrackBar
                 If myThemePaint.ThemeSupported Then
                     Dim g As Graphics = Me.CreateGraphics
                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, CInt(getThumbPartsStyle), CInt(intStyle), g, rectThumb)
+                    g.Dispose()
                 End If
                 stateLast = intStyle
             End If

@@ -199,7 +199,7 @@ Namespace ThemeControl
 
             ' Drawing is limited to the invalidated area, even though DrawButton is given the
             ' whole client rectangle.
-            pevent.Graphics.Clip = New Region(pevent.ClipRectangle)
+            pevent.Graphics.SetClip(pevent.ClipRectangle)
 
             ' Draw control
             myThemePaint.DrawButton(pevent.Graphics, _

@@ -239,6 +239,10 @@ Namespace ThemeControl
         Private Shared Function GetWindowDC(ByVal hWnd As IntPtr) As IntPtr
         End Function
 
+        <DllImport("user32.dll", EntryPoint:="ReleaseDC")> _
+        Private Shared Function ReleaseDC(ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As Integer
+        End Function
+
         ''' <summary>
         ''' Standard Win32 message numbers for left button down and paint.
         ''' </summary>
@@ -276,7 +280,8 @@ Namespace ThemeControl
             MyBase.WndProc(m)
 
             If (m.Msg = WindowsMessage.WM_PAINT) Then
-                Dim g2 As Graphics = Graphics.FromHdc(GetWindowDC(Me.Handle))
+                Dim hDC As IntPtr = GetWindowDC(Me.Handle)
+                Dim g2 As Graphics = Graphics.FromHdc(hDC)
 
                 'コントロールの状態を決定
                 Dim paintMyState As ControlState
@@ -303,7 +308,9 @@ Namespace ThemeControl
                 '描画
                 myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.COMBOBOX, 1, clIn, g2, b)
 
+                ' Graphics を捨ててもウィンドウの DC は残るので、返す
                 g2.Dispose()
+                ReleaseDC(Me.Handle, hDC)
             End If
         End Sub
 
@@ -358,8 +365,13 @@ Namespace ThemeControl
 
             g.DrawImage(canvas, 0, 0, Width, Height)
 
-            ' An empty Region constructor is infinite, so this removes the clipping set above.
-            g.Clip = New Region()
+            ' This removes the clipping set above.
+            g.ResetClip()
+
+            '作業用の画像と領域を解放する
+            cg.Dispose()
+            canvas.Dispose()
+            bg.Dispose()
         End Sub
 
         Protected ReadOnly Property DropDownButtonBounds() As Rectangle

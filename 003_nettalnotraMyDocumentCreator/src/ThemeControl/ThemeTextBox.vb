@@ -29,7 +29,12 @@ Namespace ThemeControl
 
             ' GetWindowDC covers the whole window, including the non-client area, so coordinates
             ' start at the window's outer top-left corner.
-            DrawEditFrame(Graphics.FromHdc(GetWindowDC(Me.Handle)))
+            ' 描き終えたら Graphics とウィンドウの DC を解放する
+            Dim hDC As IntPtr = GetWindowDC(Me.Handle)
+            Using g As Graphics = Graphics.FromHdc(hDC)
+                DrawEditFrame(g)
+            End Using
+            ReleaseDC(Me.Handle, hDC)
 
         End If
 
@@ -39,6 +44,10 @@ Namespace ThemeControl
 #Region " API "
 
     <DllImport("user32.dll")> Private Shared Overloads Function GetWindowDC(ByVal hWnd As IntPtr) As IntPtr
+
+    End Function
+
+    <DllImport("user32.dll")> Private Shared Function ReleaseDC(ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As Integer
 
     End Function
 
@@ -107,7 +116,12 @@ Namespace ThemeControl
         g.DrawImage(myBitmap, 0, 0, Me.Width, Me.Height)
 
         '描画領域を解除する
-        g.Clip = New Region
+        g.ResetClip()
+
+        '作業用の画像と領域を解放する
+        g2.Dispose()
+        myBitmap.Dispose()
+        myBorderDraw.Dispose()
 
     End Sub
 #End Region

@@ -86,7 +86,7 @@ Public Class ThemeToolBar
     <StructLayoutAttribute(LayoutKind.Sequential)> _
     Protected Structure NMHDR
         Public hwndFrom As IntPtr
-        Public idFrom As Integer
+        Public idFrom As IntPtr
         Public code As Integer
     End Structure
 
@@ -94,9 +94,9 @@ Public Class ThemeToolBar
     Protected Structure NMCUSTOMDRAW
         Public hdr As NMHDR
         Public dwDrawStage As Integer
-        Public hdc As Integer
+        Public hdc As IntPtr
         Public rc As RECT
-        Public dwItemSpec As UInt32
+        Public dwItemSpec As IntPtr
         Public uItemState As UInt32
         Public lItemParam As IntPtr
     End Structure
@@ -108,9 +108,9 @@ Public Class ThemeToolBar
     <StructLayoutAttribute(LayoutKind.Sequential)> _
     Protected Structure NMTBCUSTOMDRAW
         Public nmcd As NMCUSTOMDRAW
-        Public hbrMonoDither As Integer
-        Public hbrLines As Integer
-        Public hpenLines As Integer
+        Public hbrMonoDither As IntPtr
+        Public hbrLines As IntPtr
+        Public hpenLines As IntPtr
         Public clrText As Integer
         Public clrMark As Integer
         Public clrTextHighlight As Integer
@@ -372,6 +372,8 @@ Public Class ThemeToolBar
                                  bmp, Image), rImage.X, rImage.Y, Color. _
                                  Transparent)
                             End If
+                            ' ImageList は描くたびに新しい複製を返すので、ここで解放する
+                            bmp.Dispose()
                         End If
 
                         'テキストの描画
@@ -424,7 +426,7 @@ Public Class ThemeToolBar
 
                             If (st And CustomDrawItemState.CDIS_CHECKED) > 0 _
                              OrElse 0 < (st And CustomDrawItemState. _
-                             CDIS_CHECKED) Then
+                             CDIS_SELECTED) Then
                                 pState = ThemeXP.UxThemeToolBarStates.TS_PRESSED
                             End If
 

@@ -107,7 +107,7 @@ Public Class ThemeTrackBar
       System.Runtime.InteropServices.LayoutKind.Sequential)> _
     Protected Structure NMHDR
         Public hwndFrom As IntPtr
-        Public idFrom As Integer
+        Public idFrom As IntPtr
         Public code As Integer
     End Structure
 
@@ -120,9 +120,9 @@ Public Class ThemeTrackBar
     Protected Structure NMCUSTOMDRAW
         Public hdr As NMHDR
         Public dwDrawStage As Integer
-        Public hdc As Integer
+        Public hdc As IntPtr
         Public rc As RECT
-        Public dwItemSpec As UInt32
+        Public dwItemSpec As IntPtr
         Public uItemState As UInt32
         Public lItemParam As IntPtr
     End Structure
@@ -225,7 +225,7 @@ Public Class ThemeTrackBar
                      New Size(nmcd.rc.right - nmcd.rc.left, _
                      nmcd.rc.bottom - nmcd.rc.top))
 
-                    If CType(nmcd.dwItemSpec, TrackBarCustomDraw) = _
+                    If CType(nmcd.dwItemSpec.ToInt32(), TrackBarCustomDraw) = _
                      TrackBarCustomDraw.TBCD_CHANNEL Then
                         Dim part As ThemeXP.UxThemeTRACKBARParts = _
                          ThemeXP.UxThemeTRACKBARParts.TKP_TRACK
@@ -241,7 +241,7 @@ Public Class ThemeTrackBar
                         ' customDrawn is set only after the draw returns. A part whose draw throws
                         ' is left to the native control.
                         customDrawn = True
-                    ElseIf CType(nmcd.dwItemSpec, TrackBarCustomDraw) = _
+                    ElseIf CType(nmcd.dwItemSpec.ToInt32(), TrackBarCustomDraw) = _
                      TrackBarCustomDraw.TBCD_THUMB Then
                         Dim part As ThemeXP.UxThemeTRACKBARParts = _
                          getThumbPartsStyle()
@@ -284,7 +284,7 @@ Public Class ThemeTrackBar
                         stateLast = state
 
                         customDrawn = True
-                    ElseIf CType(nmcd.dwItemSpec, TrackBarCustomDraw) = _
+                    ElseIf CType(nmcd.dwItemSpec.ToInt32(), TrackBarCustomDraw) = _
                      TrackBarCustomDraw.TBCD_TICS Then
 
                     End If
@@ -343,6 +343,7 @@ Public Class ThemeTrackBar
                     myThemePaint.DrawThemeParts(ThemeControlPaint. _
                      ThemePartsClass.TrackBar, _
                      getThumbPartsStyle(), state, g, rectThumb)
+                    g.Dispose()
                 End If
 
                 stateLast = state
@@ -401,6 +402,7 @@ Public Class ThemeTrackBar
                     myThemePaint.DrawThemeParts(ThemeControlPaint. _
                      ThemePartsClass.TrackBar, _
                      getThumbPartsStyle(), state, g, rectThumb)
+                    g.Dispose()
                 End If
 
                 stateLast = state
