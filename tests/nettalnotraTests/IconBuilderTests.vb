@@ -42,6 +42,18 @@ Public Class IconBuilderTests
         Return prj
     End Function
 
+    ''' <summary>
+    ''' ビルドを始め、Done が来るまで待つ。
+    ''' </summary>
+    Private Shared Sub BuildAndWait(ByVal builder As IconBuilder, ByVal prj As Project)
+        Dim done As New ManualResetEvent(False)
+        Dim handler As IconBuilder.DoneEventHandler = Sub() done.Set()
+        AddHandler builder.Done, handler
+        builder.Build(prj)
+        Assert.True(done.WaitOne(60000))
+        RemoveHandler builder.Done, handler
+    End Sub
+
     <Fact>
     Public Sub PngOutputsBehindTheLicenceLandInTheBuildFolder()
         Dim prj As Project = MakeProject(1, New String() {"Red", "Blue"})
@@ -52,10 +64,7 @@ Public Class IconBuilderTests
         prj.VistaPng = True
 
         Dim builder As New IconBuilder()
-        Dim done As New ManualResetEvent(False)
-        AddHandler builder.Done, Sub() done.Set()
-        builder.Build(prj)
-        Assert.True(done.WaitOne(60000))
+        BuildAndWait(builder, prj)
         Assert.False(builder.Result.BuildError)
 
         ' 区切り文字を名前に含むファイルがプロジェクトのフォルダーにできていない
@@ -103,12 +112,9 @@ Public Class IconBuilderTests
         Dim prj As Project = MakeProject(1, New String() {"Red", "Blue"})
         prj.PngIntroduction = True
         Dim builder As New IconBuilder()
-        Dim done As New AutoResetEvent(False)
-        AddHandler builder.Done, Sub() done.Set()
         For intBuild As Integer = 1 To 2
             prj.IsRebuild = True
-            builder.Build(prj)
-            Assert.True(done.WaitOne(60000))
+            BuildAndWait(builder, prj)
         Next
         ' 2 個のアイコンは左の 2 枠だけに並ぶ
         Using bmp As New Bitmap(strFolder & "build0" & Path.DirectorySeparatorChar & "Introduction Pixel16.png")
@@ -126,17 +132,13 @@ Public Class IconBuilderTests
         lr.PixelVistaImage.ColorChange = "True"
         lr.PixelVistaImage.RedPercent = "赤"
         Dim builder As New IconBuilder()
-        Dim done As New AutoResetEvent(False)
-        AddHandler builder.Done, Sub() done.Set()
-        builder.Build(prj)
-        Assert.True(done.WaitOne(60000))
+        BuildAndWait(builder, prj)
         Assert.True(builder.Result.BuildError)
 
         ' ビルドフォルダーの名前のファイルがあって、フォルダーを作れない
         lr.PixelVistaImage.ColorChange = "False"
         File.WriteAllText(strFolder & "build0", "")
-        builder.Build(prj)
-        Assert.True(done.WaitOne(60000))
+        BuildAndWait(builder, prj)
         Assert.True(builder.Result.BuildError)
         Assert.Equal(1, builder.Result.Errors.Count)
     End Sub
