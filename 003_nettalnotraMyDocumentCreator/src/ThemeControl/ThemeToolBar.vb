@@ -202,8 +202,7 @@ Public Class ThemeToolBar
                 Dim customDrawn As Boolean = False
                 Dim g As Graphics = Nothing
                 Try
-                    g = Graphics.FromHdc(CType( _
-                         nmcd.nmcd.hdc, IntPtr))
+                    g = Graphics.FromHdc(nmcd.nmcd.hdc)
 
                     Dim rbut As New Rectangle( _
                      New System.Drawing.Point(nmcd.nmcd.rc.left, nmcd.nmcd.rc.top), _
@@ -255,41 +254,41 @@ Public Class ThemeToolBar
                                      MouseButtons = Windows.Forms. _
                                      MouseButtons.Left Then
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 3, 2, g, rbut)
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 4, 3, g, rDropDown)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rbut)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rDropDown)
                                         End With
                                     Else
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 3, 2, g, rbut)
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 4, 2, g, rDropDown)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rbut)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rDropDown)
                                         End With
                                     End If
                                 Else
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 1, 2, g, rbut)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rbut)
                                     End With
                                 End If
                             Case CustomDrawItemState.CDIS_CHECKED
                                 If DDB Then
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 3, 5, g, rbut)
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 4, 5, g, rDropDown)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_CHECKED, g, rbut)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_CHECKED, g, rDropDown)
                                     End With
                                 Else
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 1, 5, g, rbut)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_CHECKED, g, rbut)
                                     End With
                                 End If
                             Case CustomDrawItemState.CDIS_CHECKED Or _
                              CustomDrawItemState.CDIS_HOT
                                 If DDB Then
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 3, 6, g, rbut)
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 4, 6, g, rDropDown)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, g, rbut)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, g, rDropDown)
                                     End With
                                 Else
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 1, 6, g, rbut)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, g, rbut)
                                     End With
                                 End If
                             Case Else
@@ -297,30 +296,30 @@ Public Class ThemeToolBar
                                  CDIS_SELECTED)) Then
                                     If DDB Then
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 3, 3, g, rbut)
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 4, 3, g, rDropDown)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rbut)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rDropDown)
                                         End With
                                     Else
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 1, 3, g, rbut)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rbut)
                                         End With
                                     End If
                                 Else
                                     If DDB Then
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 3, 1, g, rbut)
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 4, 1, g, rDropDown)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rbut)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rDropDown)
                                         End With
                                     Else
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 1, 1, g, rbut)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rbut)
                                         End With
                                     End If
                                 End If
                         End Select
 
                         'Imageリストの取得とイメージのサイズ決定
-                        Dim bmp As bitmap = Nothing
+                        Dim bmp As Bitmap = Nothing
                         Dim rImage As New Rectangle
 
                         ' An index outside the ImageList draws no image, but rImage still takes
@@ -330,7 +329,7 @@ Public Class ThemeToolBar
                              AndAlso (Me.ImageList.Images.Count > btn. _
                              ImageIndex) Then
                                 bmp = CType(Me.ImageList.Images(btn. _
-                                 ImageIndex), bitmap)
+                                 ImageIndex), Bitmap)
                             End If
 
                             rImage.Size = Me.ImageList.ImageSize
@@ -364,12 +363,11 @@ Public Class ThemeToolBar
                         'イメージの描画
                         If Not bmp Is Nothing Then
                             If btn.Enabled Then
-                                g.DrawImage(CType(bmp, Image), rImage)
+                                g.DrawImage(bmp, rImage)
                             Else
                                 ' Only X and Y are passed, so a disabled image is drawn at its own
                                 ' size rather than at rImage's.
-                                ControlPaint.DrawImageDisabled(g, CType( _
-                                 bmp, Image), rImage.X, rImage.Y, Color. _
+                                ControlPaint.DrawImageDisabled(g, bmp, rImage.X, rImage.Y, Color. _
                                  Transparent)
                             End If
                             ' ImageList は描くたびに新しい複製を返すので、ここで解放する
@@ -378,16 +376,16 @@ Public Class ThemeToolBar
 
                         'テキストの描画
                         If Not btn.Text = "" Then
-                            Dim rtext As New Rectangle
+                            Dim rText As New Rectangle
                             Dim strFormat As ContentAlignment
 
                             Select Case Me.TextAlign
                                 Case ToolBarTextAlign.Right
                                     ' The caption sits right of the image, e.g. a button 75 wide
                                     ' with a 16-pixel image gives width 75 - 16 - 10 = 49.
-                                    rtext.Location = rImage.Location
-                                    rtext.Offset(rImage.Width, 0)
-                                    rtext.Size = New Size(rbut.Width - _
+                                    rText.Location = rImage.Location
+                                    rText.Offset(rImage.Width, 0)
+                                    rText.Size = New Size(rbut.Width - _
                                      rImage.Width - 10, rImage.Height)
                                     strFormat = ContentAlignment. _
                                      MiddleCenter
@@ -395,16 +393,16 @@ Public Class ThemeToolBar
                                     ' The caption sits under the image, bottom-aligned, with
                                     ' height equal to the button height minus the image height
                                     ' minus 5.
-                                    rtext.Location = New System.Drawing.Point(rbut.Left, _
+                                    rText.Location = New System.Drawing.Point(rbut.Left, _
                                      rImage.Top)
-                                    rtext.Offset(0, rImage.Height)
+                                    rText.Offset(0, rImage.Height)
                                     If (0 < (st And CustomDrawItemState. _
                                         CDIS_SELECTED) OrElse 0 < (st And _
                                         CustomDrawItemState. _
                                         CDIS_CHECKED)) Then
-                                        rtext.Offset(1, 0)
+                                        rText.Offset(1, 0)
                                     End If
-                                    rtext.Size = New Size(rbut.Width, _
+                                    rText.Size = New Size(rbut.Width, _
                                      rbut.Height - rImage.Height - 5)
                                     strFormat = ContentAlignment. _
                                      BottomCenter
@@ -430,9 +428,7 @@ Public Class ThemeToolBar
                                 pState = ThemeXP.UxThemeToolBarStates.TS_PRESSED
                             End If
 
-                            ' rText is the rtext declared above, because Visual Basic names are
-                            ' not case-sensitive.
-                            myThemePaint.DrawThemeText(ThemeControlPaint.ThemePartsClass.Toolbar, 3, pState, g, rText, btn.Text, Me.Font, strFormat)
+                            myThemePaint.DrawThemeText(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, pState, g, rText, btn.Text, Me.Font, strFormat)
                         End If
 
                         ' This is set only after the body, image and caption are drawn. An
@@ -450,14 +446,13 @@ Public Class ThemeToolBar
                 ' A new Graphics is needed because the previous one was disposed. The parent
                 ' background goes under each separator first.
                 Try
-                    g = Graphics.FromHdc(CType( _
-                     nmcd.nmcd.hdc, IntPtr))
+                    g = Graphics.FromHdc(nmcd.nmcd.hdc)
                     For Each btn As ToolBarButton In Me.Buttons
                         If btn.Style = ToolBarButtonStyle.Separator Then
                             Dim r As Rectangle = btn.Rectangle
                             myThemePaint.DrawThemeParentBackground(Me. _
                              Handle, g, r)
-                            myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, 5, 1, g, r)
+                            myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SEPARATOR, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, r)
                         End If
                     Next
                 Catch ex As Exception
