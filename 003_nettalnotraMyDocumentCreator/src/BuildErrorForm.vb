@@ -7,16 +7,16 @@ Public Class BuildErrorForm
 
         colItemToNode = New Hashtable
 
-        Dim iteror As IEnumerator = result.Errors.GetEnumerator()
+        Dim enmError As IEnumerator = result.Errors.GetEnumerator()
         Dim linenumber As Integer = 0
-        While iteror.MoveNext()
-            Dim current As DictionaryEntry = iteror.Current
+        While enmError.MoveNext()
+            Dim current As DictionaryEntry = enmError.Current
             Dim item As Object = current.Key
             Dim node As TreeNode = Nothing
-            Dim iteror2 As IEnumerator = NodeToProperty.GetEnumerator()
+            Dim enmNode As IEnumerator = NodeToProperty.GetEnumerator()
             Dim nodename As String = ""
-            While iteror2.MoveNext()
-                Dim current2 As DictionaryEntry = iteror2.Current
+            While enmNode.MoveNext()
+                Dim current2 As DictionaryEntry = enmNode.Current
                 If current2.Value Is item Then
                     node = DirectCast(current2.Key, TreeNode)
                     Exit While
@@ -26,17 +26,16 @@ Public Class BuildErrorForm
                 nodename = node.Text
             End If
 
-            Dim iteror3 As IEnumerator = CType(current.Value, ArrayList).GetEnumerator()
-            While iteror3.MoveNext()
+            Dim enmText As IEnumerator = CType(current.Value, ArrayList).GetEnumerator()
+            While enmText.MoveNext()
                 linenumber += 1
-                Dim _path As String = CStr(linenumber)
-                Dim _listview As New ListViewItem(_path)
-                _listview.SubItems.Add(CStr(iteror3.Current))
-                _listview.SubItems.Add(nodename)
-                _listview.Checked = True
-                myListView.Items.Add(_listview)
+                Dim lvItem As New ListViewItem(CStr(linenumber))
+                lvItem.SubItems.Add(CStr(enmText.Current))
+                lvItem.SubItems.Add(nodename)
+                lvItem.Checked = True
+                myListView.Items.Add(lvItem)
                 If Not node Is Nothing Then
-                    colItemToNode.Add(_listview, node)
+                    colItemToNode.Add(lvItem, node)
                 End If
             End While
         End While

@@ -71,9 +71,9 @@ Public Class HowToBuildForm
     End Property
 
     '************************************************************************
-    ' プロパティ    : Public Property PixcelVista As Boolean
+    ' プロパティ    : Public Property PixelVista As Boolean
     '************************************************************************
-    Public Property PixcelVista() As Boolean
+    Public Property PixelVista() As Boolean
         Get
             ' Reflects the 256 x 256 size checkbox.
             Return chkPixelVista.Checked

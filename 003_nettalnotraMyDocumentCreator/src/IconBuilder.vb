@@ -805,14 +805,14 @@ Public Class IconBuilder
         introG.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
 
         ' 配置処理
-        Dim intService As Int32 = 0
+        Dim intIconIndex As Int32 = 0
         For h As Int32 = 0 To vercount - 1
             For w As Int32 = 0 To horcount - 1
-                If icons.Count <= intService Then
+                If icons.Count <= intIconIndex Then
                     Exit For
                 End If
-                introG.DrawImage(DirectCast(icons(intService), Bitmap), New Point(w * iconwidth, h * iconwidth))
-                intService += 1
+                introG.DrawImage(DirectCast(icons(intIconIndex), Bitmap), New Point(w * iconwidth, h * iconwidth))
+                intIconIndex += 1
             Next
         Next
         introBmp.Save(filename)

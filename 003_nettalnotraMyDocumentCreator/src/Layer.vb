@@ -30,7 +30,7 @@ Imports System.Collections
     ''' Stored as text with default "0". Lower numbers are drawn beneath higher ones.
     ''' </summary>
     Private propZOrder As Forms.IPropertyItem = Nothing
-    Private Sub initPropertZOrder()
+    Private Sub initPropZOrder()
         propZOrder = New Forms.PropertyItem("ZOrder", _
             "0", _
             "表示順を指定します。数字が小さいものが下に表示され、順に上に重ねられるレイヤとなります。", _
@@ -39,11 +39,11 @@ Imports System.Collections
     End Sub
     Public Property ZOrder() As String
         Get
-            If propZOrder Is Nothing Then initPropertZOrder()
+            If propZOrder Is Nothing Then initPropZOrder()
             Return propZOrder.Value
         End Get
         Set(ByVal value As String)
-            If propZOrder Is Nothing Then initPropertZOrder()
+            If propZOrder Is Nothing Then initPropZOrder()
             propZOrder.Value = value
         End Set
     End Property
@@ -84,7 +84,7 @@ Imports System.Collections
         Dim category As ArrayList
         category = New ArrayList()
         With category
-            If propZOrder Is Nothing Then initPropertZOrder()
+            If propZOrder Is Nothing Then initPropZOrder()
             If propVariationLevel Is Nothing Then initPropVariationLevel()
             .Add(propZOrder)
             .Add(propVariationLevel)

@@ -377,7 +377,7 @@ Public Class MainForm
                 .Pixel24 = Me.myProject.Pixel24
                 .Pixel32 = Me.myProject.Pixel32
                 .Pixel48 = Me.myProject.Pixel48
-                .PixcelVista = Me.myProject.PixelVista
+                .PixelVista = Me.myProject.PixelVista
                 .Color256 = Me.myProject.Color256
                 .PngIntroduction = Me.myProject.PngIntroduction
                 .PngPixel64 = Me.myProject.PngPixel64
@@ -394,7 +394,7 @@ Public Class MainForm
                 Me.myProject.Pixel24 = .Pixel24
                 Me.myProject.Pixel32 = .Pixel32
                 Me.myProject.Pixel48 = .Pixel48
-                Me.myProject.PixelVista = .PixcelVista
+                Me.myProject.PixelVista = .PixelVista
                 Me.myProject.Color256 = .Color256
                 Me.myProject.PngIntroduction = .PngIntroduction
                 Me.myProject.PngPixel64 = .PngPixel64

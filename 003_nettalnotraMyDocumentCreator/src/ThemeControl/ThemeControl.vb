@@ -137,7 +137,7 @@ Namespace ThemeControl
 
             'Checkの状態を設定
             Dim state As ThemeControlPaint.CheckBoxState
-            Dim Theimagx As Bitmap
+            Dim image As Bitmap
             Dim blnChecked As Boolean = False, blnMixed As Boolean = False
             If Me.Checked Then blnChecked = True
             ' Mixed is tested before checked in every branch below, because an Indeterminate check
@@ -183,16 +183,16 @@ Namespace ThemeControl
                 End Select
             End If
 
-            Theimagx = Nothing
+            image = Nothing
             ' Image takes priority over ImageList; with neither, no image is passed.
             If Not Me.Image Is Nothing Then
-                Theimagx = CType(Me.Image, Bitmap)
+                image = CType(Me.Image, Bitmap)
             ElseIf Not Me.ImageList Is Nothing AndAlso Me.ImageIndex >= 0 Then
                 'ImageListがある
-                Theimagx = CType(Me.ImageList.Images(Me.ImageIndex), Bitmap)
+                image = CType(Me.ImageList.Images(Me.ImageIndex), Bitmap)
             End If
 
-            myThemePaint.DrawCheckBox(pevent.Graphics, New Rectangle(0, 0, Me.Width, Me.Height), state, Me.Focused, Me.Text, Me.Font, CType(Me.TextAlign, ContentAlignment), Theimagx, CType(Me.ImageAlign, ContentAlignment))
+            myThemePaint.DrawCheckBox(pevent.Graphics, New Rectangle(0, 0, Me.Width, Me.Height), state, Me.Focused, Me.Text, Me.Font, CType(Me.TextAlign, ContentAlignment), image, CType(Me.ImageAlign, ContentAlignment))
 
         End Sub
 
