@@ -135,17 +135,17 @@ Public Class ThemeToolBar
         Dim nmcdTB As NMTBCUSTOMDRAW = CType(m.GetLParam(GetType(NMTBCUSTOMDRAW)), NMTBCUSTOMDRAW)
 
         ' イベントの発信元が自分か確認する
-        If CType(nmcdTB.nmcd.hdr.hwndFrom, IntPtr) <> Handle Then
+        If nmcdTB.nmcd.hdr.hwndFrom <> Handle Then
             Return
         End If
 
         ' 描画開始イベント
-        If nmcdTB.nmcd.dwDrawStage = CType(CustomDrawDrawStateFlags.CDDS_PREPAINT, Integer) Then
+        If nmcdTB.nmcd.dwDrawStage = CustomDrawDrawStateFlags.CDDS_PREPAINT Then
             ' Without this reply, no per-button CDDS_ITEMPREPAINT notifications arrive, and the
             ' toolbar is painted entirely by default.
             m.Result = CType(CustomDrawReturnFlags.CDRF_NOTIFYITEMDRAW, IntPtr)
 
-        ElseIf nmcdTB.nmcd.dwDrawStage = CType(CustomDrawDrawStateFlags.CDDS_ITEMPREPAINT, Integer) Then
+        ElseIf nmcdTB.nmcd.dwDrawStage = CustomDrawDrawStateFlags.CDDS_ITEMPREPAINT Then
             ' 描画せず、自分の描画をWindowsに伝えるフラグ
             Dim overRide As Boolean = False
             Dim g As Graphics = Nothing
@@ -199,7 +199,7 @@ Public Class ThemeToolBar
                     ' CHECKED with HOT, and CHECKED alone match only when no other bit such as
                     ' FOCUS is also set. Every other combination goes to Case Else.
                     Select Case itemState
-                        Case CType(CustomDrawItemState.CDIS_HOT, CustomDrawItemState)    ' MouseOver
+                        Case CustomDrawItemState.CDIS_HOT    ' MouseOver
                             'MouseOver
                             If blnDropDown Then
                                 ' DropDownの場合
@@ -207,84 +207,84 @@ Public Class ThemeToolBar
                                     And MouseButtons = Windows.Forms.MouseButtons.Left) Then
                                     'マウスで押されている時
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_HOT, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_HOT, _
                                                                 g, _
                                                                 rcItem)
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_PRESSED, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_PRESSED, _
                                                                 g, _
                                                                 rcDropDown)
                                 Else
                                     'マウスがホーバーしてる時
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_HOT, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_HOT, _
                                                                 g, _
                                                                 rcItem)
 
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_HOT, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_HOT, _
                                                                 g, _
                                                                 rcDropDown)
                                 End If
                             Else
                                 'DropdDownでは無い場合
                                 myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                            CType(ThemeXP.UxThemeToolBarParts.TP_BUTTON, Integer), _
-                                                            CType(ThemeXP.UxThemeToolBarStates.TS_HOT, Integer), _
+                                                            ThemeXP.UxThemeToolBarParts.TP_BUTTON, _
+                                                            ThemeXP.UxThemeToolBarStates.TS_HOT, _
                                                             g, _
                                                             rcItem)
                             End If
 
-                        Case (CType(CustomDrawItemState.CDIS_CHECKED, CustomDrawItemState) Or CType(CustomDrawItemState.CDIS_HOT, CustomDrawItemState))    ' MouseOver & Checked
+                        Case (CustomDrawItemState.CDIS_CHECKED Or CustomDrawItemState.CDIS_HOT)    ' MouseOver & Checked
                             ' Checked
                             'ToolBarButtonStyleはcheckは無いっぽい？
                             If blnDropDown Then
                                 ' DropDownの場合
                                 myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                            CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, Integer), _
-                                                            CType(ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, Integer), _
+                                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, _
+                                                            ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, _
                                                             g, _
                                                             rcItem)
 
                                 myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                            CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, Integer), _
-                                                            CType(ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, Integer), _
+                                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, _
+                                                            ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, _
                                                             g, _
                                                             rcDropDown)
                             Else
                                 'DropdDownでは無い場合
                                 myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                            CType(ThemeXP.UxThemeToolBarParts.TP_BUTTON, Integer), _
-                                                            CType(ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, Integer), _
+                                                            ThemeXP.UxThemeToolBarParts.TP_BUTTON, _
+                                                            ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, _
                                                             g, _
                                                             rcItem)
                             End If
 
-                        Case CType(CustomDrawItemState.CDIS_CHECKED, CustomDrawItemState)
+                        Case CustomDrawItemState.CDIS_CHECKED
                             'Checked
                             'ToolBarButtonStyleはcheckは無いっぽい？
                             If blnDropDown Then
                                 ' DropDownの場合
                                 myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                            CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, Integer), _
-                                                            CType(ThemeXP.UxThemeToolBarStates.TS_CHECKED, Integer), _
+                                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, _
+                                                            ThemeXP.UxThemeToolBarStates.TS_CHECKED, _
                                                             g, _
                                                             rcItem)
 
                                 myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                            CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, Integer), _
-                                                            CType(ThemeXP.UxThemeToolBarStates.TS_CHECKED, Integer), _
+                                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, _
+                                                            ThemeXP.UxThemeToolBarStates.TS_CHECKED, _
                                                             g, _
                                                             rcDropDown)
                             Else
                                 'DropdDownでは無い場合
                                 myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                            CType(ThemeXP.UxThemeToolBarParts.TP_BUTTON, Integer), _
-                                                            CType(ThemeXP.UxThemeToolBarStates.TS_CHECKED, Integer), _
+                                                            ThemeXP.UxThemeToolBarParts.TP_BUTTON, _
+                                                            ThemeXP.UxThemeToolBarStates.TS_CHECKED, _
                                                             g, _
                                                             rcItem)
                             End If
@@ -292,26 +292,26 @@ Public Class ThemeToolBar
                         Case Else
                             ' In this case only the SELECTED bit is checked. Disabled, focused or
                             ' marked items without it draw as normal buttons.
-                            If (CType(CustomDrawItemState.CDIS_SELECTED, CustomDrawItemState) And itemState) > 0 Then
+                            If (CustomDrawItemState.CDIS_SELECTED And itemState) > 0 Then
                                 ' Pressed
                                 If blnDropDown Then
                                     ' DropDownの場合
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_PRESSED, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_PRESSED, _
                                                                 g, _
                                                                 rcItem)
 
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_PRESSED, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_PRESSED, _
                                                                 g, _
                                                                 rcDropDown)
                                 Else
                                     ' DropdDownでは無い場合
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_BUTTON, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_PRESSED, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_BUTTON, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_PRESSED, _
                                                                 g, _
                                                                 rcItem)
                                 End If
@@ -320,21 +320,21 @@ Public Class ThemeToolBar
                                 If blnDropDown Then
                                     ' DropDownの場合
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_NORMAL, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_NORMAL, _
                                                                 g, _
                                                                 rcItem)
 
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_NORMAL, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_NORMAL, _
                                                                 g, _
                                                                 rcDropDown)
                                 Else
                                     ' DropdDownでは無い場合
                                     myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                                CType(ThemeXP.UxThemeToolBarParts.TP_BUTTON, Integer), _
-                                                                CType(ThemeXP.UxThemeToolBarStates.TS_NORMAL, Integer), _
+                                                                ThemeXP.UxThemeToolBarParts.TP_BUTTON, _
+                                                                ThemeXP.UxThemeToolBarStates.TS_NORMAL, _
                                                                 g, _
                                                                 rcItem)
                                 End If
@@ -374,8 +374,8 @@ Public Class ThemeToolBar
 
                     ' Pressed or checked buttons nudge the icon 1 px right and 1 px down, so the
                     ' button looks pushed in.
-                    If (((CType(CustomDrawItemState.CDIS_SELECTED, CustomDrawItemState) And itemState) > 0) _
-                                OrElse ((CType(CustomDrawItemState.CDIS_CHECKED, CustomDrawItemState) And itemState) > 0)) Then
+                    If (((CustomDrawItemState.CDIS_SELECTED And itemState) > 0) _
+                                OrElse ((CustomDrawItemState.CDIS_CHECKED And itemState) > 0)) Then
                         'Pressed or Checkのときはズレてみる
                         rcIcon.Offset(1, 1)
                     End If
@@ -412,8 +412,8 @@ Public Class ThemeToolBar
                                 ' that reason only a horizontal shift is added below.
                                 rcText.Location = New System.Drawing.Point(rcItem.Left, rcIcon.Top)
                                 rcText.Offset(0, rcIcon.Height)
-                                If ((CType(CustomDrawItemState.CDIS_SELECTED, CustomDrawItemState) And itemState) > 0 _
-                                ) OrElse ((CType(CustomDrawItemState.CDIS_CHECKED, CustomDrawItemState) And itemState) > 0) Then
+                                If ((CustomDrawItemState.CDIS_SELECTED And itemState) > 0 _
+                                ) OrElse ((CustomDrawItemState.CDIS_CHECKED And itemState) > 0) Then
                                     'Pressedの時はすこしずらす
                                     rcText.Offset(1, 0)
                                 End If
@@ -429,22 +429,22 @@ Public Class ThemeToolBar
                         Dim itemStyle As ThemeXP.UxThemeToolBarStates = ThemeXP.UxThemeToolBarStates.TS_NORMAL
                         ' Later checks win: pressed or checked overrides disabled, which overrides
                         ' hot.
-                        If (itemState And CType(CustomDrawItemState.CDIS_HOT, CustomDrawItemState)) > 0 Then
+                        If (itemState And CustomDrawItemState.CDIS_HOT) > 0 Then
                             itemStyle = ThemeXP.UxThemeToolBarStates.TS_HOT
                         End If
-                        If (itemState And CType(CustomDrawItemState.CDIS_DISABLED, CustomDrawItemState)) > 0 Then
+                        If (itemState And CustomDrawItemState.CDIS_DISABLED) > 0 Then
                             itemStyle = ThemeXP.UxThemeToolBarStates.TS_DISABLED
                         End If
-                        If ((itemState And CType(CustomDrawItemState.CDIS_CHECKED, CustomDrawItemState)) > 0) _
-                            OrElse ((itemState And CType(CustomDrawItemState.CDIS_SELECTED, CustomDrawItemState)) > 0) Then
+                        If ((itemState And CustomDrawItemState.CDIS_CHECKED) > 0) _
+                            OrElse ((itemState And CustomDrawItemState.CDIS_SELECTED) > 0) Then
                             itemStyle = ThemeXP.UxThemeToolBarStates.TS_PRESSED
                         End If
 
                         ' Text is always drawn with the split-button part, whatever the button's
                         ' style, and only its state varies.
                         myThemePaint.DrawThemeText(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                    CType(ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, Integer), _
-                                                    CType(itemStyle, Integer), _
+                                                    ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, _
+                                                    itemStyle, _
                                                     g, _
                                                     rcText, _
                                                     btn.Text, _
@@ -472,8 +472,8 @@ Public Class ThemeToolBar
                     If (btn.Style = ToolBarButtonStyle.Separator) Then
                         myThemePaint.DrawThemeParentBackground(Handle, g, btn.Rectangle)
                         myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                            CType(ThemeXP.UxThemeToolBarParts.TP_SEPARATOR, Integer), _
-                                            CType(ThemeXP.UxThemeToolBarStates.TS_NORMAL, Integer), _
+                                            ThemeXP.UxThemeToolBarParts.TP_SEPARATOR, _
+                                            ThemeXP.UxThemeToolBarStates.TS_NORMAL, _
                                             g, _
                                             btn.Rectangle)
                     End If
