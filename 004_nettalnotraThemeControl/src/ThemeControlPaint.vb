@@ -195,11 +195,11 @@ Public Class ThemeControlPaint
 
     Public Sub ReleaseAllThemeHandle()
         If colThemeHandle IsNot Nothing Then
-            Dim enumth As IDictionaryEnumerator
-            enumth = colThemeHandle.GetEnumerator
-            While enumth.MoveNext
+            Dim enmThemeHandle As IDictionaryEnumerator
+            enmThemeHandle = colThemeHandle.GetEnumerator
+            While enmThemeHandle.MoveNext
                 Try
-                    CType(enumth.Value, ThemeHandle).Release()
+                    CType(enmThemeHandle.Value, ThemeHandle).Release()
                 Catch ex As Exception
                 End Try
             End While
@@ -235,9 +235,9 @@ Public Class ThemeControlPaint
                 ' While the HDC is held the Graphics object must not be used for GDI+ drawing. It
                 ' is released in Finally before returning.
                 bHDC = g.GetHdc
-                Dim thret As Integer
-                thret = ThemeXP.DrawThemeParentBackground(hwnd, bHDC, RectangleToRECT(bounds))
-                If thret <> 0 Then
+                Dim hresult As Integer
+                hresult = ThemeXP.DrawThemeParentBackground(hwnd, bHDC, RectangleToRECT(bounds))
+                If hresult <> 0 Then
                     ret = False
                 End If
             Catch ex As Exception
@@ -269,25 +269,25 @@ Public Class ThemeControlPaint
         Dim ret As Boolean = False
         ret = InitializeThemeParts(themeh)
         If ret Then
-            Dim bHDC As IntPtr, thret As Integer
+            Dim bHDC As IntPtr, hresult As Integer
             Dim ttbounds As ThemeXP.RECT
             Try
                 bHDC = g.GetHdc
                 ' The same rectangle is passed as the drawing bounds and as the clip rectangle, so
                 ' the part is never painted outside bounds. Any nonzero HRESULT counts as failure.
-                thret = ThemeXP.DrawThemeBackground(themeh.Handle, _
+                hresult = ThemeXP.DrawThemeBackground(themeh.Handle, _
                                                     bHDC, _
                                                     parts, _
                                                     state, _
                                                     RectangleToRECT(bounds), _
                                                     RectangleToRECT(bounds))
-                If thret <> 0 Then
+                If hresult <> 0 Then
                     ret = False
                     ' Exit Try still runs the Finally, so the HDC is released on every path.
                     Exit Try
                 End If
                 If checkContentsBounds Then
-                    thret = ThemeXP.GetThemeBackgroundContentRect(themeh.Handle, _
+                    hresult = ThemeXP.GetThemeBackgroundContentRect(themeh.Handle, _
                                                                   bHDC, _
                                                                   parts, _
                                                                   state, _
@@ -296,7 +296,7 @@ Public Class ThemeControlPaint
                     ' contentsBounds is written before the result is checked, so it can be set
                     ' even when the function returns False.
                     contentsBounds = RECTtoRectangle(ttbounds)
-                    If thret <> 0 Then
+                    If hresult <> 0 Then
                         ret = False
                         Exit Try
                     End If
@@ -330,7 +330,7 @@ Public Class ThemeControlPaint
         Dim ret As Boolean = False
         ret = InitializeThemeParts(themeh)
         If ret Then
-            Dim bHDC As IntPtr, thret As Integer
+            Dim bHDC As IntPtr, hresult As Integer
             Dim ttbounds As ThemeXP.RECT, hFont As IntPtr, hOrgFont As IntPtr
             Try
                 bHDC = g.GetHdc
@@ -341,7 +341,7 @@ Public Class ThemeControlPaint
                 ' The nested Try restores and deletes the font on every path, including Exit Try
                 ' and exceptions, while the HDC is still held.
                 Try
-                    thret = ThemeXP.DrawThemeText(themeh.Handle, _
+                    hresult = ThemeXP.DrawThemeText(themeh.Handle, _
                                                   bHDC, _
                                                   parts, _
                                                   state, _
@@ -350,12 +350,12 @@ Public Class ThemeControlPaint
                                                   flag, _
                                                   ThemeXP.DrawTextAdditionalFlags.NULL, _
                                                   RectangleToRECT(bounds))
-                    If thret <> 0 Then
+                    If hresult <> 0 Then
                         ret = False
                         Exit Try
                     End If
                     If checkMeasureBounds Then
-                        thret = ThemeXP.GetThemeTextExtent(themeh.Handle, _
+                        hresult = ThemeXP.GetThemeTextExtent(themeh.Handle, _
                                                            bHDC, _
                                                            parts, _
                                                            state, _
@@ -365,7 +365,7 @@ Public Class ThemeControlPaint
                                                            RectangleToRECT(bounds), _
                                                            ttbounds)
                         MeasureBounds = RECTtoRectangle(ttbounds)
-                        If thret <> 0 Then
+                        If hresult <> 0 Then
                             ret = False
                             Exit Try
                         End If
@@ -397,20 +397,20 @@ Public Class ThemeControlPaint
         Dim ret As Boolean = False
         ret = InitializeThemeParts(themeh)
         If ret Then
-            Dim bHDC As IntPtr, tret As Integer
+            Dim bHDC As IntPtr, hresult As Integer
             Dim ttSize As ThemeXP.SIZE
             Try
                 bHDC = g.GetHdc
                 ' TS_TRUE asks for the part's unscaled size, and the empty RECT leaves it
                 ' unconstrained. partsSize is only written on success.
-                tret = ThemeXP.GetThemePartSize(themeh.Handle, _
+                hresult = ThemeXP.GetThemePartSize(themeh.Handle, _
                                                 bHDC, _
                                                 parts, _
                                                 state, _
                                                 New ThemeXP.RECT(), _
                                                 ThemeXP.THEMESIZE.TS_TRUE, _
                                                 ttSize)
-                If tret = 0 Then
+                If hresult = 0 Then
                     partsSize = New Size(ttSize.Width, ttSize.Height)
                 Else
                     ret = False
@@ -753,10 +753,10 @@ Public Class ThemeControlPaint
         Dim contentsBounds As Rectangle
         ' The handle is fetched before ThemeSupported is checked. Fetching only caches an unopened
         ' handle, so it makes no theme call when styles are off.
-        Dim bth As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
+        Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
 
         If ThemeSupported Then
-            ret = DrawThemeParts(bth, _
+            ret = DrawThemeParts(themeh, _
                                  ThemeXP.BP_PARTS.BP_PUSHBUTTON, _
                                  state, _
                                  g, _
@@ -775,7 +775,7 @@ Public Class ThemeControlPaint
             If Not String.IsNullOrEmpty(text) AndAlso font IsNot Nothing Then
                 Dim txtFlg As Integer
                 txtFlg = ContentAlignmentToDrawTextFlags(textAlign) Or ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_WORD_ELLIPSIS
-                ret = DrawThemeText(bth, _
+                ret = DrawThemeText(themeh, _
                                     ThemeXP.BP_PARTS.BP_PUSHBUTTON, _
                                     state, _
                                     g, _
@@ -808,48 +808,48 @@ Public Class ThemeControlPaint
                                  Optional ByVal textAlign As ContentAlignment = ContentAlignment.MiddleCenter, _
                                  Optional ByVal image As Bitmap = Nothing, _
                                  Optional ByVal imageAlign As ContentAlignment = ContentAlignment.MiddleCenter)
-        Dim butst As Windows.Forms.ButtonState
+        Dim classicState As Windows.Forms.ButtonState
         Select Case state
             Case ButtonState.Pressed
-                butst = Windows.Forms.ButtonState.Pushed
+                classicState = Windows.Forms.ButtonState.Pushed
             Case ButtonState.Disabled
-                butst = Windows.Forms.ButtonState.Inactive
+                classicState = Windows.Forms.ButtonState.Inactive
             Case Else
-                butst = Windows.Forms.ButtonState.Normal
+                classicState = Windows.Forms.ButtonState.Normal
         End Select
 
         If focus Then
             ' With focus, the button is inset one pixel on each side and a black border fills the
             ' gap. For bounds 0, 0, 75, 23 the button covers 1, 1, 73, 21.
-            ControlPaint.DrawButton(g, New Rectangle(bounds.X + 1, bounds.Y + 1, bounds.Width - 2, bounds.Height - 2), butst)
+            ControlPaint.DrawButton(g, New Rectangle(bounds.X + 1, bounds.Y + 1, bounds.Width - 2, bounds.Height - 2), classicState)
             ControlPaint.DrawBorder(g, bounds, Color.Black, ButtonBorderStyle.Solid)
         Else
-            ControlPaint.DrawButton(g, bounds, butst)
+            ControlPaint.DrawButton(g, bounds, classicState)
         End If
 
         ' Content is inset 4 pixels on every side, so 75 x 23 leaves 67 x 15. Bounds of 4 pixels
         ' or less in either direction get no image, text or focus rectangle.
         If (bounds.Width > 4) AndAlso (bounds.Height > 4) Then
-            Dim gry As Boolean
+            Dim disabled As Boolean
             Dim txtColor As Color
-            Dim cba As Rectangle
+            Dim contentsBounds As Rectangle
 
-            cba = New Rectangle(bounds.X + 4, bounds.Y + 4, bounds.Width - 8, bounds.Height - 8)
+            contentsBounds = New Rectangle(bounds.X + 4, bounds.Y + 4, bounds.Width - 8, bounds.Height - 8)
 
-            gry = (state = ButtonState.Disabled)
+            disabled = (state = ButtonState.Disabled)
 
-            DrawImage(g, cba, image, imageAlign, gry)
+            DrawImage(g, contentsBounds, image, imageAlign, disabled)
 
             txtColor = SystemColors.ControlText
 
-            If gry Then
+            If disabled Then
                 txtColor = SystemColors.ControlLight
             End If
 
-            DrawText(g, cba, text, txtColor, font, textAlign, gry)
+            DrawText(g, contentsBounds, text, txtColor, font, textAlign, disabled)
 
             If focus Then
-                ControlPaint.DrawFocusRectangle(g, cba)
+                ControlPaint.DrawFocusRectangle(g, contentsBounds)
             End If
         End If
     End Sub
@@ -908,16 +908,16 @@ Public Class ThemeControlPaint
         Dim ret As Boolean = False
         Dim radSize As Size
         Dim contentsBounds As Rectangle
-        Dim bth As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
+        Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
 
         If ThemeSupported Then
             ' The glyph's true width sets how much of bounds it occupies. It is drawn in a strip
             ' of that width and of the full height.
-            ret = GetThemePartsTrueSize(bth, ThemeXP.BP_PARTS.BP_RADIOBUTTON,
+            ret = GetThemePartsTrueSize(themeh, ThemeXP.BP_PARTS.BP_RADIOBUTTON,
                                         state, g, radSize)
         End If
         If ret Then
-            ret = DrawThemeParts(bth, _
+            ret = DrawThemeParts(themeh, _
                                  ThemeXP.BP_PARTS.BP_RADIOBUTTON, _
                                  state, _
                                  g, _
@@ -946,7 +946,7 @@ Public Class ThemeControlPaint
             If Not String.IsNullOrEmpty(text) AndAlso font IsNot Nothing Then
                 Dim txtFlg As Integer
                 txtFlg = ContentAlignmentToDrawTextFlags(textAlign) Or ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_WORD_ELLIPSIS
-                ret = DrawThemeText(bth, _
+                ret = DrawThemeText(themeh, _
                                     ThemeXP.BP_PARTS.BP_RADIOBUTTON, _
                                     state, _
                                     g, _
@@ -977,15 +977,15 @@ Public Class ThemeControlPaint
                                       Optional ByVal textAlign As ContentAlignment = ContentAlignment.MiddleLeft, _
                                       Optional ByVal image As Bitmap = Nothing, _
                                       Optional ByVal imageAlign As ContentAlignment = ContentAlignment.MiddleCenter)
-        Dim butst As Windows.Forms.ButtonState
+        Dim classicState As Windows.Forms.ButtonState
         Select Case state
             Case RadioButtonState.UnCheckedPressed, _
                     RadioButtonState.CheckedPressed
-                butst = Windows.Forms.ButtonState.Pushed
+                classicState = Windows.Forms.ButtonState.Pushed
             Case RadioButtonState.UnCheckedDisabled, RadioButtonState.CheckedDisabled
-                butst = Windows.Forms.ButtonState.Inactive
+                classicState = Windows.Forms.ButtonState.Inactive
             Case Else
-                butst = Windows.Forms.ButtonState.Normal
+                classicState = Windows.Forms.ButtonState.Normal
         End Select
         Select Case state
             Case RadioButtonState.CheckedNormal, _
@@ -994,33 +994,33 @@ Public Class ThemeControlPaint
                     RadioButtonState.CheckedDisabled
                 ' Checked is a flag added on top of Normal, Pushed or Inactive, so a state that is
                 ' both pressed and checked draws a pushed, checked glyph.
-                butst = butst Or Windows.Forms.ButtonState.Checked
+                classicState = classicState Or Windows.Forms.ButtonState.Checked
         End Select
 
         ' The classic glyph is a fixed 13 pixels wide and content starts at 17, which keeps the
         ' same 4-pixel gap as the themed path.
         ControlPaint.DrawRadioButton(g, New Rectangle(bounds.Left,
                                                       bounds.Top,
-                                                      13, bounds.Height), butst)
+                                                      13, bounds.Height), classicState)
 
         Dim bgnd As Rectangle = New Rectangle(bounds.Left + 17, bounds.Top, bounds.Width - 17, bounds.Height)
-        Dim gry As Boolean
+        Dim disabled As Boolean
         Select Case state
             Case RadioButtonState.UnCheckedDisabled, _
                     RadioButtonState.CheckedDisabled
-                gry = True
+                disabled = True
             Case Else
-                gry = False
+                disabled = False
         End Select
 
-        DrawImage(g, bgnd, image, imageAlign, gry)
+        DrawImage(g, bgnd, image, imageAlign, disabled)
 
         Dim txtColor As Color
         txtColor = SystemColors.ControlText
-        If gry Then
+        If disabled Then
             txtColor = SystemColors.ControlLight
         End If
-        DrawText(g, bgnd, text, txtColor, font, textAlign, gry)
+        DrawText(g, bgnd, text, txtColor, font, textAlign, disabled)
 
         If focus Then
             ControlPaint.DrawFocusRectangle(g, bgnd)
@@ -1085,14 +1085,14 @@ Public Class ThemeControlPaint
         Dim ret As Boolean = False
         Dim chkSize As Size
         Dim contentsBounds As Rectangle
-        Dim bth As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
+        Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
 
         If ThemeSupported Then
-            ret = GetThemePartsTrueSize(bth, ThemeXP.BP_PARTS.BP_CHECKBOX,
+            ret = GetThemePartsTrueSize(themeh, ThemeXP.BP_PARTS.BP_CHECKBOX,
                                         state, g, chkSize)
         End If
         If ret Then
-            ret = DrawThemeParts(bth, _
+            ret = DrawThemeParts(themeh, _
                                  ThemeXP.BP_PARTS.BP_CHECKBOX, _
                                  state, _
                                  g, _
@@ -1120,7 +1120,7 @@ Public Class ThemeControlPaint
             If Not String.IsNullOrEmpty(text) AndAlso font IsNot Nothing Then
                 Dim txtFlg As Integer
                 txtFlg = ContentAlignmentToDrawTextFlags(textAlign) Or ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_WORD_ELLIPSIS
-                ret = DrawThemeText(bth, _
+                ret = DrawThemeText(themeh, _
                                     ThemeXP.BP_PARTS.BP_CHECKBOX, _
                                     state, _
                                     g, _
@@ -1151,30 +1151,30 @@ Public Class ThemeControlPaint
                                       Optional ByVal textAlign As ContentAlignment = ContentAlignment.MiddleLeft, _
                                       Optional ByVal image As Bitmap = Nothing, _
                                       Optional ByVal imageAlign As ContentAlignment = ContentAlignment.MiddleCenter)
-        Dim butst As Windows.Forms.ButtonState
+        Dim classicState As Windows.Forms.ButtonState
         Select Case state
             Case CheckBoxState.UnCheckedPressed, _
                     CheckBoxState.CheckedPressed, _
                     CheckBoxState.MixedPressed
-                butst = Windows.Forms.ButtonState.Pushed
+                classicState = Windows.Forms.ButtonState.Pushed
             Case CheckBoxState.UnCheckedDisabled, _
                     CheckBoxState.CheckedDisabled, _
                     CheckBoxState.MixedDisabled
-                butst = Windows.Forms.ButtonState.Inactive
+                classicState = Windows.Forms.ButtonState.Inactive
             Case Else
-                butst = Windows.Forms.ButtonState.Normal
+                classicState = Windows.Forms.ButtonState.Normal
         End Select
         Select Case state
             Case CheckBoxState.CheckedNormal, _
                     CheckBoxState.CheckedHot, _
                     CheckBoxState.CheckedPressed, _
                     CheckBoxState.CheckedDisabled
-                butst = butst Or Windows.Forms.ButtonState.Checked
+                classicState = classicState Or Windows.Forms.ButtonState.Checked
         End Select
 
         ControlPaint.DrawCheckBox(g, New Rectangle(bounds.Left,
                                                       bounds.Top,
-                                                      13, bounds.Height), butst)
+                                                      13, bounds.Height), classicState)
 
         ' Mixed states do not get the Checked flag, so the box is drawn empty and a 7 x 7 square
         ' marks it. The square sits 3 pixels inside a 13-pixel box centred in the height: with
@@ -1195,24 +1195,24 @@ Public Class ThemeControlPaint
         End Select
 
         Dim bgnd As Rectangle = New Rectangle(bounds.Left + 17, bounds.Top, bounds.Width - 17, bounds.Height)
-        Dim gry As Boolean
+        Dim disabled As Boolean
         Select Case state
             Case CheckBoxState.UnCheckedDisabled, _
                     CheckBoxState.CheckedDisabled, _
                     CheckBoxState.MixedDisabled
-                gry = True
+                disabled = True
             Case Else
-                gry = False
+                disabled = False
         End Select
 
-        DrawImage(g, bgnd, image, imageAlign, gry)
+        DrawImage(g, bgnd, image, imageAlign, disabled)
 
         Dim txtColor As Color
         txtColor = SystemColors.ControlText
-        If gry Then
+        If disabled Then
             txtColor = SystemColors.ControlLight
         End If
-        DrawText(g, bgnd, text, txtColor, font, textAlign, gry)
+        DrawText(g, bgnd, text, txtColor, font, textAlign, disabled)
 
         If focus Then
             ControlPaint.DrawFocusRectangle(g, bgnd)
@@ -1269,9 +1269,9 @@ Public Class ThemeControlPaint
                                   bounds.Top + lineY,
                                   bounds.Width,
                                   bounds.Height - lineY)
-        Dim bth As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
+        Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
         If ThemeSupported Then
-            ret = DrawThemeParts(bth, _
+            ret = DrawThemeParts(themeh, _
                                      ThemeXP.BP_PARTS.BP_GROUPBOX, _
                                      state, _
                                      g, _
@@ -1314,7 +1314,7 @@ Public Class ThemeControlPaint
                 ' HotkeyPrefix.Show and underlines the next character.
                 flag = ThemeXP.DrawTextFlags.DT_LEFT Or ThemeXP.DrawTextFlags.DT_TOP Or _
                         ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_NOPREFIX
-                ret = DrawThemeText(bth, _
+                ret = DrawThemeText(themeh, _
                                     ThemeXP.BP_PARTS.BP_GROUPBOX, _
                                     state, _
                                     g, _
@@ -1454,10 +1454,10 @@ Public Class ThemeControlPaint
                             Optional ByVal SortArrow As HeaderSortArrow = HeaderSortArrow.None)
         Dim ret As Boolean = False
         Dim contentsBounds As Rectangle
-        Dim bth As ThemeHandle = GetThemeHandle(ThemePartsClass.Header)
+        Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Header)
 
         If ThemeSupported Then
-            ret = DrawThemeParts(bth, _
+            ret = DrawThemeParts(themeh, _
                                  ThemeXP.HP_PARTS.HP_HEADERITEM, _
                                  state, _
                                  g, _
@@ -1478,7 +1478,7 @@ Public Class ThemeControlPaint
                 txtFlg = ContentAlignmentToDrawTextFlags(textAlign) Or ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_WORD_ELLIPSIS
                 Dim txtbound As Rectangle
 
-                ret = DrawThemeText(bth, _
+                ret = DrawThemeText(themeh, _
                                     ThemeXP.HP_PARTS.HP_HEADERITEM, _
                                     state, _
                                     g, _
@@ -1528,36 +1528,36 @@ Public Class ThemeControlPaint
         End If
 
         If (bounds.Width > 4) AndAlso (bounds.Height > 4) Then
-            Dim gry As Boolean
+            Dim disabled As Boolean
             Dim txtColor As Color
-            Dim cba As Rectangle
+            Dim contentsBounds As Rectangle
 
             ' Classic content is inset 4 pixels on the left and 2 on the other sides, so 100 x 20
             ' leaves 94 x 16.
-            cba = New Rectangle(bounds.X + 4, bounds.Y + 2, bounds.Width - 6, bounds.Height - 4)
+            contentsBounds = New Rectangle(bounds.X + 4, bounds.Y + 2, bounds.Width - 6, bounds.Height - 4)
 
-            gry = (state = 4)
+            disabled = (state = 4)
 
-            DrawImage(g, cba, image, imageAlign, gry)
+            DrawImage(g, contentsBounds, image, imageAlign, disabled)
 
             txtColor = SystemColors.ControlText
 
-            If gry Then
+            If disabled Then
                 txtColor = SystemColors.ControlLight
             End If
 
-            DrawText(g, cba, text, txtColor, font, textAlign, gry)
+            DrawText(g, contentsBounds, text, txtColor, font, textAlign, disabled)
 
             If SortArrow <> HeaderSortArrow.None Then
                 ' The arrow area starts after the measured text width inside the content area and
                 ' ends 2 pixels before its right edge.
-                Dim SizeF As SizeF = g.MeasureString(text, font, New SizeF(cba.Width, cba.Height))
-                Dim har As Rectangle = New Rectangle(cba.Left + SizeF.Width, _
-                                                     cba.Top, _
-                                                     CInt(cba.Width - SizeF.Width - 2), _
-                                                     cba.Height)
+                Dim textSize As SizeF = g.MeasureString(text, font, New SizeF(contentsBounds.Width, contentsBounds.Height))
+                Dim arrowBounds As Rectangle = New Rectangle(contentsBounds.Left + textSize.Width, _
+                                                     contentsBounds.Top, _
+                                                     CInt(contentsBounds.Width - textSize.Width - 2), _
+                                                     contentsBounds.Height)
                 DrawHederSortArrow(g,
-                               har,
+                               arrowBounds,
                                SortArrow, _
                                False)
             End If
@@ -1662,7 +1662,7 @@ Public Class ThemeControlPaint
         Dim ret As Boolean = False
         Dim nparts As ThemeXP.UXGLYPHPARTS
         Dim nstate As ThemeXP.UxThemeGLYPHStates
-        Dim bth As ThemeHandle = GetThemeHandle(ThemePartsClass.Treeview)
+        Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Treeview)
         nparts = ThemeXP.UXGLYPHPARTS.TVP_GLYPH
         nstate = ThemeXP.UxThemeGLYPHStates.GLPS_CLOSED
         If opened Then
@@ -1673,7 +1673,7 @@ Public Class ThemeControlPaint
         Dim bounds As Rectangle = New Rectangle(location, _
                                                 GetTreeviewGlyph(g))
         If ThemeSupported Then
-            ret = DrawThemeParts(bth, _
+            ret = DrawThemeParts(themeh, _
                                  nparts, _
                                  nstate, _
                                  g, _
@@ -1720,13 +1720,13 @@ Public Class ThemeControlPaint
     End Function
 
     Public Function GetThemeTreeviewGlyph(ByVal g As Graphics) As Size
-        Dim bth As ThemeHandle = GetThemeHandle(ThemePartsClass.Treeview)
+        Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Treeview)
         Dim nstate As ThemeXP.UxThemeGLYPHStates
         nstate = ThemeXP.UxThemeGLYPHStates.GLPS_CLOSED
         ' The function's own return variable receives the size through the ByRef argument. The
         ' size of the closed glyph is used, and a failure throws instead of returning an empty
         ' size.
-        If Not GetThemePartsTrueSize(bth, _
+        If Not GetThemePartsTrueSize(themeh, _
                                      ThemeXP.UXGLYPHPARTS.TVP_GLYPH, _
                                      nstate, _
                                      g, _

@@ -142,36 +142,36 @@ Public Class ThemeRadioButton
         OnPaintBackground(pevent)
 
         '状態取得
-        Dim RGS As ThemeControlPaint.RadioButtonState
+        Dim radiobuttonstate As ThemeControlPaint.RadioButtonState
         Dim blnChecked As Boolean = False
         If Me.Checked = True Then
             blnChecked = True
         End If
         If Me.Enabled = False OrElse Me.myState = ControlState.Disabled Then
             If blnChecked = True Then
-                RGS = ThemeControlPaint.RadioButtonState.CheckedDisabled
+                radiobuttonstate = ThemeControlPaint.RadioButtonState.CheckedDisabled
             Else
-                RGS = ThemeControlPaint.RadioButtonState.UnCheckedDisabled
+                radiobuttonstate = ThemeControlPaint.RadioButtonState.UnCheckedDisabled
             End If
         Else
             Select Case Me.myState
                 Case ControlState.Hot
                     If blnChecked = True Then
-                        RGS = ThemeControlPaint.RadioButtonState.CheckedHot
+                        radiobuttonstate = ThemeControlPaint.RadioButtonState.CheckedHot
                     Else
-                        RGS = ThemeControlPaint.RadioButtonState.UnCheckedHot
+                        radiobuttonstate = ThemeControlPaint.RadioButtonState.UnCheckedHot
                     End If
                 Case ControlState.Normal
                     If blnChecked = True Then
-                        RGS = ThemeControlPaint.RadioButtonState.CheckedNormal
+                        radiobuttonstate = ThemeControlPaint.RadioButtonState.CheckedNormal
                     Else
-                        RGS = ThemeControlPaint.RadioButtonState.UnCheckedNormal
+                        radiobuttonstate = ThemeControlPaint.RadioButtonState.UnCheckedNormal
                     End If
                 Case ControlState.Pressed
                     If blnChecked = True Then
-                        RGS = ThemeControlPaint.RadioButtonState.CheckedPressed
+                        radiobuttonstate = ThemeControlPaint.RadioButtonState.CheckedPressed
                     Else
-                        RGS = ThemeControlPaint.RadioButtonState.UnCheckedPressed
+                        radiobuttonstate = ThemeControlPaint.RadioButtonState.UnCheckedPressed
                     End If
             End Select
         End If
@@ -189,7 +189,7 @@ Public Class ThemeRadioButton
         myThemePaint.DrawRadioButton( _
             pevent.Graphics, _
             New System.Drawing.Rectangle(0, 0, Me.Width, Me.Height), _
-            RGS, Me.Focused, Me.Text, Me.Font, _
+            radiobuttonstate, Me.Focused, Me.Text, Me.Font, _
             Me.TextAlign, _
             img, Me.ImageAlign _
             )
