@@ -76,8 +76,7 @@ Public Class MultiIconReader
 		' The header is read first and its Count decides how many 16-byte entries follow.
 		myIconHeader = New IconHeader(streamIconRead)
 		Dim x As Int32
-		Dim Cnt As Int32 = myIconHeader.Count
-		For x = 1 To Cnt
+		For x = 1 To myIconHeader.Count
 			colIconEntry.Add(New IconEntry(streamIconRead))
 		Next
 		'

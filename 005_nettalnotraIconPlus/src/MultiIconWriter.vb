@@ -450,18 +450,18 @@ Public Class MultiIconWriter
 		' save the data
 		'
 		colIconEntry.Add(tmpIconDirEntry)
-		Dim seio As SaveData
-		seio.BmpInfoH = tmpBITMAPINFOHEADER
+		Dim data As SaveData
+		data.BmpInfoH = tmpBITMAPINFOHEADER
 		Select Case ico.ColorDepth
 			Case 1, 4, 8
-				seio.Pal = ico.Pal
+				data.Pal = ico.Pal
 			Case Else
-				seio.Pal = Nothing
+				data.Pal = Nothing
 		End Select
-		seio.DXor = xorData
-		seio.DAnd = andData
-		seio.cc = cc
-		colIconData.Add(seio)
+		data.DXor = xorData
+		data.DAnd = andData
+		data.cc = cc
+		colIconData.Add(data)
 	End Sub
 	#End Region
 
@@ -475,7 +475,6 @@ Public Class MultiIconWriter
 	''' Turns the icon into a bitmap and adds that, with alpha as the default type.
 	''' </summary>
 	Public Sub Add(ByVal iconItem As System.Drawing.Icon, Optional ByVal type As ICONTYPE = ICONTYPE.Col_ALPHA)
-		Dim iplus As New IconPlus
 		Dim bmpIconItem As System.Drawing.Bitmap = IconPlus.GetAlphaIconBitmap(iconItem)
 		'
 		Call Add(bmpIconItem, type)
@@ -589,9 +588,9 @@ Public Class MultiIconWriter
 		colIconEntrySave = New ArrayList
 		Dim j As Int16
 		Dim x As Int32
-		Dim MVWriteIcon As ICONDIR
-		Dim MVEntry As ICONDIRENTRY
-		Dim tData As SaveData
+		Dim icoHd As ICONDIR
+		Dim icoEntry As ICONDIRENTRY
+		Dim data As SaveData
 		Dim o As Object
 		Dim i As Int32 = 0
 		For Each o In colIcon
@@ -599,21 +598,21 @@ Public Class MultiIconWriter
 			i = i + 1
 		Next
 		' Number of badges
-		MVWriteIcon.idReserved = 0
-		MVWriteIcon.idType = 1
-		MVWriteIcon.idCount = CShort(colIconEntry.Count)
+		icoHd.idReserved = 0
+		icoHd.idType = 1
+		icoHd.idCount = CShort(colIconEntry.Count)
 		' -3.(1+2+3+.+n) Calculate Image Offset
-		Dim tmpImageOffset As Integer = Len(MVWriteIcon) + (Len(MVEntry) * colIconEntry.Count)
+		Dim tmpImageOffset As Integer = Len(icoHd) + (Len(icoEntry) * colIconEntry.Count)
 		' With FineThumbnail on, 17 bytes are skipped before each image. Those gap bytes are never
 		' written.
 		If blnFineThumbnail Then tmpImageOffset += 17 'fine thumbnail add 17 byte
 		' Re - Write each Entry Header
 		For x = 0 To colIconEntry.Count - 1
-			MVEntry = CType(colIconEntry(x), ICONDIRENTRY)
-			MVEntry.dwImageOffset = tmpImageOffset
-			tmpImageOffset = tmpImageOffset + MVEntry.dwBytesInRes
+			icoEntry = CType(colIconEntry(x), ICONDIRENTRY)
+			icoEntry.dwImageOffset = tmpImageOffset
+			tmpImageOffset = tmpImageOffset + icoEntry.dwBytesInRes
 			If blnFineThumbnail Then tmpImageOffset += 17 'fine thumbnail add 17 byte
-			colIconEntrySave.Add(MVEntry)
+			colIconEntrySave.Add(icoEntry)
 		Next
 
 		' -5.Everything is ok, so save all
@@ -625,28 +624,28 @@ Public Class MultiIconWriter
 		End If
 		FileOpen(j, FileName, OpenMode.Binary)
 		' A record number of -1 writes at the current position.
-		FilePut(j, MVWriteIcon, -1)
+		FilePut(j, icoHd, -1)
 
 		For x = 0 To colIconEntrySave.Count - 1
-			MVEntry = CType(colIconEntrySave(x), ICONDIRENTRY)
-			FilePut(j, MVEntry, -1)
+			icoEntry = CType(colIconEntrySave(x), ICONDIRENTRY)
+			FilePut(j, icoEntry, -1)
 		Next
 		Dim i2 As Int32
 		For x = 0 To colIconData.Count - 1
-			tData = CType(colIconData(x), SaveData)
+			data = CType(colIconData(x), SaveData)
 			' File positions in Seek count from 1, so the 0-based offset gets 1 added.
 			Seek(j, CType(colIconEntrySave.Item(x), ICONDIRENTRY).dwImageOffset + 1)
-			FilePut(j, tData.BmpInfoH, -1)
+			FilePut(j, data.BmpInfoH, -1)
 
-			If Not IsNothing(tData.Pal) Then
+			If Not IsNothing(data.Pal) Then
 				' Writes exactly cc palette entries, matching the size counted in dwBytesInRes.
-				For i2 = 0 To tData.cc - 1
-					FilePut(j, tData.Pal(i2), -1)
+				For i2 = 0 To data.cc - 1
+					FilePut(j, data.Pal(i2), -1)
 				Next
 			End If
 			' False writes the raw bytes with no array descriptor.
-			FilePut(j, tData.DXor, -1, False)
-			FilePut(j, tData.DAnd, -1, False)
+			FilePut(j, data.DXor, -1, False)
+			FilePut(j, data.DAnd, -1, False)
 		Next
 		FileClose(j)
 	End Sub

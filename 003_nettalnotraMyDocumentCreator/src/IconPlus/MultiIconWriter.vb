@@ -328,7 +328,7 @@ Public Class MultiIconWriter
         Dim dWidth As Integer
         Dim ColCount As Integer
 
-        Dim Tmp As SaveData
+        Dim data As SaveData
         Dim InfoH As BITMAPINFOHEADER
         Dim IconDirEntry As ICONDIRENTRY
 
@@ -544,24 +544,24 @@ Public Class MultiIconWriter
         'コレクション追加
         colIconEntry.Add(IconDirEntry)
 
-        Tmp = New SaveData()
-        Tmp.BmpInfoH = InfoH
+        data = New SaveData()
+        data.BmpInfoH = InfoH
 
         '色数でコピーするパレットを決定
         Select Case ico.ColorDepth
             Case 1, 4, 8
-                Tmp.Pal = ico.Pal
+                data.Pal = ico.Pal
 
             Case Else
-                Tmp.Pal = Nothing
+                data.Pal = Nothing
 
         End Select
 
-        Tmp.DXor = pD
-        Tmp.DAnd = pB
-        Tmp.cc = ColCount
+        data.DXor = pD
+        data.DAnd = pB
+        data.cc = ColCount
 
-        colIconData.Add(Tmp)
+        colIconData.Add(data)
 
     End Sub
 
