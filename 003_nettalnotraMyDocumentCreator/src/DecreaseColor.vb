@@ -32,39 +32,39 @@ Public Class DecreaseColor
 
         Using target As New BitmapBits(decreased)
             Using source As New BitmapBits(full)
-                Dim memory As New ArrayList()
-                Dim extremely As New ArrayList()
+                Dim palette As New ArrayList()
+                Dim frequency As New ArrayList()
 
                 For j As Integer = 0 To full.Width - 1
                     For k As Integer = 0 To full.Height - 1
-                        Dim top As Color = source.Data(j, k)
-                        If (top.A > 164) Then
-                            top = Color.FromArgb(255, level * (top.R \ level), level * (top.G \ level), level * (top.B \ level))
-                            Dim iteror As IEnumerator = memory.GetEnumerator()
+                        Dim pixel As Color = source.Data(j, k)
+                        If (pixel.A > 164) Then
+                            pixel = Color.FromArgb(255, level * (pixel.R \ level), level * (pixel.G \ level), level * (pixel.B \ level))
+                            Dim enmColor As IEnumerator = palette.GetEnumerator()
                             Dim count As Integer = 0
-                            Dim flag As Boolean = False
-                            While iteror.MoveNext()
-                                Dim current As Color = CType(iteror.Current, Color)
+                            Dim blnFound As Boolean = False
+                            While enmColor.MoveNext()
+                                Dim current As Color = CType(enmColor.Current, Color)
 
-                                If top.Equals(current) Then
-                                    extremely(count) = extremely(count) + 1
-                                    flag = True
-                                    target.Data(j, k) = top
+                                If pixel.Equals(current) Then
+                                    frequency(count) = frequency(count) + 1
+                                    blnFound = True
+                                    target.Data(j, k) = pixel
                                     Exit While
                                 End If
-                                count = CInt(CType(count, Integer)) + 1
+                                count += 1
                             End While
-                            If (Not flag) Then
-                                memory.Add(CType(top, Object))
-                                extremely.Add(1)
-                                target.Data(j, k) = top
+                            If (Not blnFound) Then
+                                palette.Add(pixel)
+                                frequency.Add(1)
+                                target.Data(j, k) = pixel
                             End If
                         End If
 
                     Next k
                 Next j
 
-                colorcount = memory.Count
+                colorcount = palette.Count
             End Using
         End Using
 
