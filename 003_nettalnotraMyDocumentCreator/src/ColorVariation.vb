@@ -92,9 +92,9 @@ Imports net.talnotra.MyDocumentCreator.Forms
     Private Sub initCategory()
         colCategory = New Hashtable
 
-        Dim _definiton As New ArrayList()
+        Dim category As New ArrayList()
 
-        With _definiton
+        With category
             If (Me.propIndex Is Nothing) Then initPropIndex()
             If (Me.propAdditionalName Is Nothing) Then initPropAdditionalName()
             If (Me.propAdditionFront Is Nothing) Then initPropAdditionFront()
@@ -104,19 +104,19 @@ Imports net.talnotra.MyDocumentCreator.Forms
             .Add(Me.propAdditionFront)
         End With
 
-        colCategory.Add(conCategoryDefinition, _definiton)
+        colCategory.Add(conCategoryDefinition, category)
     End Sub
     Public Sub ApplyProperties(ByRef propertylist As Forms.PropertyList) Implements IAppliedProperties.ApplyProperties
         If (Me.colCategory Is Nothing) Then
             initCategory()
         End If
-        Dim iteror As IEnumerator = Me.colCategory.GetEnumerator
-        While iteror.MoveNext
-            Dim current As DictionaryEntry = iteror.Current
+        Dim enmCategory As IEnumerator = Me.colCategory.GetEnumerator
+        While enmCategory.MoveNext
+            Dim current As DictionaryEntry = enmCategory.Current
             Dim category As String = CType(current.Key, String)
-            Dim iteror2 As IEnumerator = CType(current.Value, ArrayList).GetEnumerator
-            While iteror2.MoveNext()
-                propertylist.Add(CType(iteror2.Current, IPropertyItem), category)
+            Dim enmItem As IEnumerator = CType(current.Value, ArrayList).GetEnumerator
+            While enmItem.MoveNext()
+                propertylist.Add(CType(enmItem.Current, IPropertyItem), category)
             End While
         End While
     End Sub

@@ -83,8 +83,8 @@ Public Class Project
   Private Sub initCategory()
     Me.colCategory = New Hashtable
 
-    Dim arr As New ArrayList
-    With arr
+    Dim category As New ArrayList
+    With category
       ' Creates both items first, so the list holds the same objects that Name and Version read
       ' and write.
       If Me.propName Is Nothing Then Me.initPropName()
@@ -92,7 +92,7 @@ Public Class Project
       .Add(Me.propName)
       .Add(Me.propVersion)
     End With
-    Me.colCategory.Add("定義", arr)
+    Me.colCategory.Add("定義", category)
 
   End Sub
 

@@ -79,14 +79,14 @@ Public Class VariationLevel
     ''' </summary>
     Private Sub initCategory()
         colCategory = New Hashtable()
-        Dim arry As New ArrayList()
-        With arry
+        Dim category As New ArrayList()
+        With category
             If propLevel Is Nothing Then
                 initPropLevel()
             End If
             .Add(propLevel)
         End With
-        colCategory.Add("定義", arry)
+        colCategory.Add("定義", category)
 
     End Sub
 
