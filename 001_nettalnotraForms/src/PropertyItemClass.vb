@@ -114,8 +114,7 @@ Public Class PropertyItem
                     ' The round trip through Color stores one canonical form, e.g. "#ff0000" is
                     ' stored as "#FF0000". Text FromHtml cannot parse is stored as White's code
                     ' instead.
-                    Dim dummy As Color = ColorTranslator.FromHtml(value)
-                    value = ColorTranslator.ToHtml(dummy)
+                    value = ColorTranslator.ToHtml(ColorTranslator.FromHtml(value))
                 Catch ex As Exception
                     value = ColorTranslator.ToHtml(Color.White)
                 End Try

@@ -613,13 +613,13 @@ setvalueend:
             Dim penG As New Pen(Me.colorGrid)
             Dim brsFg As New SolidBrush(Me.ForeColor)
             Dim brsG As New SolidBrush(Me.colorGrid)
-            Dim brscct As New SolidBrush(Me.colorCategoryTitle)
+            Dim brsCategoryTitle As New SolidBrush(Me.colorCategoryTitle)
 
             Dim blnDrawD As Boolean = False
-            Dim strfRl As New StringFormat(StringFormatFlags.NoWrap)
-            strfRl.Trimming = StringTrimming.EllipsisCharacter
-            Dim strfLl As New StringFormat(StringFormatFlags.NoWrap)
-            strfLl.Trimming = StringTrimming.EllipsisPath
+            Dim strfEllipsis As New StringFormat(StringFormatFlags.NoWrap)
+            strfEllipsis.Trimming = StringTrimming.EllipsisCharacter
+            Dim strfEllipsisPath As New StringFormat(StringFormatFlags.NoWrap)
+            strfEllipsisPath.Trimming = StringTrimming.EllipsisPath
 
             For iLi = 0 To iVi - 1
                 If iLi + Me.intViewIndex > Me.colViewItem.Count - 1 Then Exit For
@@ -650,9 +650,9 @@ setvalueend:
                             rctBg = New RectangleF(2, iLi * Me.intLineHeight + 2, GlyphSpaceWidth + Me.intNameWidth, Me.intLineHeight - 1)
                         End If
                         .FillRectangle(New SolidBrush(SystemColors.Highlight), rctBg)
-                        .DrawString(pi.Name, Me.Font, New SolidBrush(SystemColors.HighlightText), rctN, strfRl)
+                        .DrawString(pi.Name, Me.Font, New SolidBrush(SystemColors.HighlightText), rctN, strfEllipsis)
                     Else
-                        .DrawString(pi.Name, Me.Font, brsFg, rctN, strfRl)
+                        .DrawString(pi.Name, Me.Font, brsFg, rctN, strfEllipsis)
                     End If
                     .DrawLine(penG, 2 + intNameWidth + GlyphSpaceWidth, 1 + iLi * Me.intLineHeight, 2 + intNameWidth + GlyphSpaceWidth, 1 + (iLi + 1) * Me.intLineHeight)
                     '値(右寄)
@@ -667,7 +667,7 @@ setvalueend:
                     Else
                         rct = New RectangleF(2 + intNameWidth + 2 + GlyphSpaceWidth, iLi * Me.intLineHeight + 3, rw - intNameWidth - GlyphSpaceWidth, Me.intLineHeight - 3)
                     End If
-                    .DrawString(pi.Value, Me.Font, brsFg, rct, strfLl)
+                    .DrawString(pi.Value, Me.Font, brsFg, rct, strfEllipsisPath)
 
                     blnDrawD = False
                 Else
@@ -691,10 +691,10 @@ setvalueend:
                         End If
                         Me.myThemePaint.DrawTreeviewGlyph(e.Graphics, New Point(4, 1 + iLi * Me.intLineHeight + 2), blnOpened)
                         Dim rct As New RectangleF(16, iLi * Me.intLineHeight + 3, rw - GlyphSpaceWidth, Me.intLineHeight - 3)
-                        .DrawString(itm.ToString(), Me.Font, brscct, rct, strfRl)
+                        .DrawString(itm.ToString(), Me.Font, brsCategoryTitle, rct, strfEllipsis)
 
                         If iLi + intViewIndex = Me.intSelectedIndex Then
-                            Dim szi As SizeF = .MeasureString(itm.ToString(), Me.Font, rct.Size, strfRl)
+                            Dim szi As SizeF = .MeasureString(itm.ToString(), Me.Font, rct.Size, strfEllipsis)
                             ControlPaint.DrawFocusRectangle(e.Graphics, New Rectangle(rct.X, rct.Y, szi.Width, szi.Height))
                         End If
                     Catch ex As Exception
@@ -999,9 +999,9 @@ setvalueend:
             ' intLineHeight is set only in Paint, so this division needs an earlier paint. For
             ' example, 386 \ 15 = 25 rows, and selecting row 30 from view 0 moves the view to 30 -
             ' 25 + 1 = 6.
-            Dim wkP As Integer = (Me.Height - 2) \ intLineHeight
-            If intViewIndex + wkP <= intSelectedIndex Then
-                intViewIndex = intSelectedIndex - wkP + 1
+            Dim intRowCount As Integer = (Me.Height - 2) \ intLineHeight
+            If intViewIndex + intRowCount <= intSelectedIndex Then
+                intViewIndex = intSelectedIndex - intRowCount + 1
             End If
         End If
     End Sub

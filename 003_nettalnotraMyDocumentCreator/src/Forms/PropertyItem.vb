@@ -68,8 +68,7 @@ Namespace Forms
         Set(ByVal Value As String)
             If Me.ValueType = IPropertyItem.PropertyValueType.ColorPreviewDialog Then
                 Try
-                    Dim _color As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(Value)
-                    Value = System.Drawing.ColorTranslator.ToHtml(_color)
+                    Value = System.Drawing.ColorTranslator.ToHtml(System.Drawing.ColorTranslator.FromHtml(Value))
                 Catch ex As Exception
                     Value = System.Drawing.ColorTranslator.ToHtml(Color.White)
                 End Try
@@ -91,8 +90,7 @@ Namespace Forms
 
     Public Function ToColor(ByVal value As String) As System.Drawing.Color Implements IPropertyItem.ToColor
         Try
-            Dim _color As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(value)
-            Return _color
+            Return System.Drawing.ColorTranslator.FromHtml(value)
         Catch ex As Exception
             Return Color.White
         End Try
@@ -100,8 +98,7 @@ Namespace Forms
 
     Public Function FromColor(ByVal value As System.Drawing.Color) As String Implements IPropertyItem.FromColor
         Try
-            Dim _string As String = System.Drawing.ColorTranslator.ToHtml(value)
-            Return _string
+            Return System.Drawing.ColorTranslator.ToHtml(value)
         Catch ex As Exception
             Return System.Drawing.ColorTranslator.ToHtml(Color.White)
         End Try
