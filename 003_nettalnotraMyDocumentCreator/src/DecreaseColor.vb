@@ -1,5 +1,4 @@
 Option Explicit On
-Imports UnsafeBitmapBits.UnsafeBitmapBits
 
 Public Class DecreaseColor
 

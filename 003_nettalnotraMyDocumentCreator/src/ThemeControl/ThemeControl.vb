@@ -3,7 +3,6 @@ Option Strict On
 
 Imports System.Runtime.InteropServices.Marshal
 Imports System.ComponentModel
-Imports Win32API
 Imports System.Runtime.InteropServices
 
 Namespace ThemeControl

@@ -1,5 +1,4 @@
 Option Strict On
-Imports net.talnotra.dotNET
 
 Namespace UserOption
     ''' <summary>
