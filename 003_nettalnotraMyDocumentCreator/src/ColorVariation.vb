@@ -52,13 +52,13 @@ Imports net.talnotra.MyDocumentCreator.Forms
     Private propAdditionFront As IPropertyItem
 
     Private Sub initPropAdditionFront()
-        Dim bool As New ArrayList()
-        bool.Add("False")
-        bool.Add("True")
+        Dim enumselect As New ArrayList()
+        enumselect.Add("False")
+        enumselect.Add("True")
 
-        propAdditionFront = New PropertyItem("AdditionFront", CType(bool(0), String), _
+        propAdditionFront = New PropertyItem("AdditionFront", enumselect(0), _
             "バリエーション名をファイル名の前につけるか？を設定します。規定値 False では後ろにつけます。", _
-            IPropertyItem.PropertyValueType.EnumSelect, bool)
+            IPropertyItem.PropertyValueType.EnumSelect, enumselect)
     End Sub
 
 

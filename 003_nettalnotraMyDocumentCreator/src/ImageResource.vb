@@ -55,14 +55,14 @@ Imports System.Collections
     Private Sub initPropSimpleColorChange()
         ' The first entry is the default value, so "False" must stay at index 0 to keep simple
         ' colour change off for new objects.
-        Dim sense As New ArrayList 'False True
-        sense.Add("False")
-        sense.Add("True")
+        Dim enumselect As New ArrayList
+        enumselect.Add("False")
+        enumselect.Add("True")
         propSimpleColorChange = New Forms.PropertyItem("SimpleColorChange", _
-            sense(0), _
+            enumselect(0), _
             "シンプル色変換を行うか？を設定します。これは ColorChange の 色変換 を簡単にしたモノで、別に扱われます。両方を有効にした場合、色変換が優先されます。", _
             Forms.IPropertyItem.PropertyValueType.EnumSelect, _
-            sense)
+            enumselect)
     End Sub
     Public Property SimpleColorChange() As String
         Get
@@ -96,14 +96,14 @@ Imports System.Collections
     Private propColorChange As Forms.IPropertyItem
     Private Sub initPropColorChange()
         ' This is the same list as SimpleColorChange, and index 0 is again the default, off.
-        Dim sense As New ArrayList 'False True
-        sense.Add("False")
-        sense.Add("True")
+        Dim enumselect As New ArrayList
+        enumselect.Add("False")
+        enumselect.Add("True")
         propColorChange = New Forms.PropertyItem("ColorChange", _
-            sense(0), _
+            enumselect(0), _
             "色変換を行うか？を設定します。", _
             Forms.IPropertyItem.PropertyValueType.EnumSelect, _
-            sense)
+            enumselect)
     End Sub
     Public Property ColorChange() As String
         Get
