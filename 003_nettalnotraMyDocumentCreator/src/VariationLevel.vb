@@ -35,9 +35,9 @@ Public Class VariationLevel
     Public Sub New(ByRef another As VariationLevel)
         With another
             Me.Level = .Level
-            Dim enc As IEnumerator = .ColorVariations.GetEnumerator()
-            While enc.MoveNext()
-                Me.ColorVariations.Add(New ColorVariation(CType(enc.Current, ColorVariation)))
+            Dim enmVariation As IEnumerator = .ColorVariations.GetEnumerator()
+            While enmVariation.MoveNext()
+                Me.ColorVariations.Add(New ColorVariation(CType(enmVariation.Current, ColorVariation)))
             End While
         End With
     End Sub
