@@ -484,14 +484,14 @@ Public Class MultiIconWriter
 		Dim c As New System.Drawing.Color
 		Dim colors As SortedList
 		Dim e As IDictionaryEnumerator
-		Dim kk As Integer
-		Dim darr As DictionaryEntry
-		Dim tmp As ICONDATA
+		Dim palIndex As Integer
+		Dim de As DictionaryEntry
+		Dim ico As ICONDATA
 		Dim i, j As Int32
-		Dim xRet As Int32
+		Dim colorIndex As Int32
 		'
 		'Initialize ICONDATA
-		NewIcon(type, bitmapItem.Width, bitmapItem.Height, tmp)
+		NewIcon(type, bitmapItem.Width, bitmapItem.Height, ico)
 		'
 		' Read width data
 		For i = 0 To bitmapItem.Width - 1
@@ -501,30 +501,30 @@ Public Class MultiIconWriter
 				c = bitmapItem.GetPixel(i, j)
 				Select Case type
 					Case ICONTYPE.Col_ALPHA
-						tmp.Data(i, j).Color = c.ToArgb
+						ico.Data(i, j).Color = c.ToArgb
 					Case ICONTYPE.Col_FULL
 						' R sits in the low byte so Col2RGB can split it back.
-						tmp.Data(i, j).Color = c.B * 256 * 256 + c.G * 256 + c.R
+						ico.Data(i, j).Color = c.B * 256 * 256 + c.G * 256 + c.R
 					Case ICONTYPE.Col_2, ICONTYPE.Col_16, ICONTYPE.Col_256
-						Dim col As New System.Drawing.Color
+						Dim rgb As New System.Drawing.Color
 						' Alpha is forced to 255, so pixels with the same RGB but different alpha
 						' share one palette index.
-						col = System.Drawing.Color.FromArgb(255, c.R, c.G, c.B)
-						If icoList.ContainsKey(col) Then
-							xRet = CInt(icoList(col))
-						ElseIf icoList.Count < tmp.Pal.Length Then
+						rgb = System.Drawing.Color.FromArgb(255, c.R, c.G, c.B)
+						If icoList.ContainsKey(rgb) Then
+							colorIndex = CInt(icoList(rgb))
+						ElseIf icoList.Count < ico.Pal.Length Then
 							' A new colour gets the next index in first-seen order.
-							xRet = icoList.Count
-							icoList.Add(col, xRet)
+							colorIndex = icoList.Count
+							icoList.Add(rgb, colorIndex)
 						Else
 							' The palette is full, so the nearest colour's index is used.
-							xRet = NearestPaletteIndex(icoList, col)
+							colorIndex = NearestPaletteIndex(icoList, rgb)
 						End If
-						tmp.Data(i, j).Color = xRet
+						ico.Data(i, j).Color = colorIndex
 				End Select
 				' For every type, alpha below 128 marks the pixel transparent in the AND mask.
 				If c.A < 128 Then
-					tmp.Data(i, j).clType = ICONCOLORTYPE.Trans
+					ico.Data(i, j).clType = ICONCOLORTYPE.Trans
 				End If
 				'
 			Next
@@ -534,40 +534,39 @@ Public Class MultiIconWriter
 				colors = New SortedList
 				' Keys and values are swapped and sorted by index, so palette slot n holds the
 				' colour that was given index n.
-				For Each darr In icoList
-					colors.Add(darr.Value, darr.Key)
+				For Each de In icoList
+					colors.Add(de.Value, de.Key)
 				Next
 				e = colors.GetEnumerator()
-				kk = 0
+				palIndex = 0
 				While (e.MoveNext())
-					darr = CType(e.Current, DictionaryEntry)
-					c = CType(darr.Value, System.Drawing.Color)
-					Dim cx As Int32 = kk
-					tmp.Pal(cx).R = c.R
-					tmp.Pal(cx).G = c.G
-					tmp.Pal(cx).B = c.B
-					kk = kk + 1
+					de = CType(e.Current, DictionaryEntry)
+					c = CType(de.Value, System.Drawing.Color)
+					ico.Pal(palIndex).R = c.R
+					ico.Pal(palIndex).G = c.G
+					ico.Pal(palIndex).B = c.B
+					palIndex = palIndex + 1
 					' Stops once all palette slots are filled.
-					If kk >= tmp.Pal.Length Then Exit While
+					If palIndex >= ico.Pal.Length Then Exit While
 				End While
 
 		End Select
 
-		colIcon.Add(tmp)
+		colIcon.Add(ico)
 	End Sub
 	'__________________________________________________
-	' Returns the index of the listed colour nearest to col.
+	' Returns the index of the listed colour nearest to rgb.
 	'
-	Private Function NearestPaletteIndex(ByVal icoList As Hashtable, ByVal col As System.Drawing.Color) As Int32
-		Dim lMin As Int32 = Int32.MaxValue
-		Dim lDistance As Int32
-		Dim darr As DictionaryEntry
-		For Each darr In icoList
-			Dim c As System.Drawing.Color = CType(darr.Key, System.Drawing.Color)
-			lDistance = (CInt(c.R) - col.R) * (CInt(c.R) - col.R) + (CInt(c.G) - col.G) * (CInt(c.G) - col.G) + (CInt(c.B) - col.B) * (CInt(c.B) - col.B)
-			If lDistance < lMin Then
-				lMin = lDistance
-				NearestPaletteIndex = CInt(darr.Value)
+	Private Function NearestPaletteIndex(ByVal icoList As Hashtable, ByVal rgb As System.Drawing.Color) As Int32
+		Dim intMin As Int32 = Int32.MaxValue
+		Dim intDistance As Int32
+		Dim de As DictionaryEntry
+		For Each de In icoList
+			Dim c As System.Drawing.Color = CType(de.Key, System.Drawing.Color)
+			intDistance = (CInt(c.R) - rgb.R) * (CInt(c.R) - rgb.R) + (CInt(c.G) - rgb.G) * (CInt(c.G) - rgb.G) + (CInt(c.B) - rgb.B) * (CInt(c.B) - rgb.B)
+			If intDistance < intMin Then
+				intMin = intDistance
+				NearestPaletteIndex = CInt(de.Value)
 			End If
 		Next
 	End Function

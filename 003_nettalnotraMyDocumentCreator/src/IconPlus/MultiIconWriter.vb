@@ -610,9 +610,9 @@ Public Class MultiIconWriter
         Dim i As Integer
         Dim j As Integer
 
-        Dim cnt As Integer
+        Dim colorIndex As Integer
         Dim col As System.Drawing.Color
-        Dim r As System.Drawing.Color
+        Dim rgb As System.Drawing.Color
 
         Dim colList As Hashtable
 
@@ -635,16 +635,16 @@ Public Class MultiIconWriter
                             ' Alpha is forced to 255 so colours that differ only in alpha share
                             ' one palette index. Indexes are handed out in the order colours are
                             ' first seen; once the palette is full, the nearest colour's index is used.
-                            r = Drawing.Color.FromArgb(255, col.R, col.G, col.B)
-                            If colList.ContainsKey(r) Then
-                                cnt = colList(r)
+                            rgb = Drawing.Color.FromArgb(255, col.R, col.G, col.B)
+                            If colList.ContainsKey(rgb) Then
+                                colorIndex = colList(rgb)
                             ElseIf colList.Count < ico.Pal.Length Then
-                                cnt = colList.Count
-                                colList.Add(r, cnt)
+                                colorIndex = colList.Count
+                                colList.Add(rgb, colorIndex)
                             Else
-                                cnt = NearestPaletteIndex(colList, r)
+                                colorIndex = NearestPaletteIndex(colList, rgb)
                             End If
-                            ico.Data(i, j).Color = cnt
+                            ico.Data(i, j).Color = colorIndex
                     End Select
 
                     '透過なビットを設定する
@@ -657,25 +657,25 @@ Public Class MultiIconWriter
 
         Select Case type
             Case ICONTYPE.Col_2, ICONTYPE.Col_16, ICONTYPE.Col_256
-                Dim qSort As SortedList
-                qSort = New SortedList()
+                Dim colors As SortedList
+                colors = New SortedList()
                 Dim e As IEnumerator = colList.GetEnumerator
                 Dim cur As DictionaryEntry
                 Do While (e.MoveNext())
                     cur = e.Current
                     ' A Hashtable enumerates in no fixed order, so the entries are re-sorted by
                     ' index to place each colour at the palette slot its pixels refer to.
-                    qSort.Add(cur.Value, cur.Key)
+                    colors.Add(cur.Value, cur.Key)
                 Loop
 
-                e = qSort.GetEnumerator()
+                e = colors.GetEnumerator()
                 Dim palIndex As Integer
-                Dim d As DictionaryEntry
+                Dim entry As DictionaryEntry
                 Dim c As Color
                 palIndex = 0
                 Do While (e.MoveNext)
-                    d = e.Current()
-                    c = d.Value
+                    entry = e.Current()
+                    c = entry.Value
                     ico.Pal(palIndex).R = c.R
                     ico.Pal(palIndex).G = c.G
                     ico.Pal(palIndex).B = c.B
