@@ -305,7 +305,7 @@ Namespace ThemeControl
                     Case ControlState.Pressed : clIn = ThemeXP.UxThemeComboBoxStates.CBXS_PRESSED
                 End Select
                 '描画
-                myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.COMBOBOX, 1, clIn, g2, b)
+                myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.ComboBox, 1, clIn, g2, b)
 
                 ' Graphics を捨ててもウィンドウの DC は残るので、返す
                 g2.Dispose()
@@ -342,7 +342,7 @@ Namespace ThemeControl
             End Select
 
             'CBの背景を描画
-            myThemePaint.DrawThemeParts(CType(15, ThemeControlPaint.ThemePartsClass), 2, clIn, cg, New Rectangle(0, 0, Width, Height))
+            myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.ComboBox, 2, clIn, cg, New Rectangle(0, 0, Width, Height))
 
             '-------------------------------------------------------------------
             '          ≡   2. 縁取りの幅を四方2ピクセルに設定  ≡

@@ -576,7 +576,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         If Me.ThemeSupported Then
             ' The content rectangle inside the border is needed to place the image, text and focus
             ' rectangle.
-            b = Me.DrawThemeParts(themeh, 1, state, g, bounds, contentsBounds, True)
+            b = Me.DrawThemeParts(themeh, ThemeXP.BP_PARTS.BP_PUSHBUTTON, state, g, bounds, contentsBounds, True)
         End If
         Dim flag As Integer
         Dim measureBounds As Rectangle
@@ -589,7 +589,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
                        ThemeXP.DrawTextFlags.WORD_ELLIPSIS
                 ' b now reflects the text result. When there is no text, b keeps the result of
                 ' drawing the part.
-                b = Me.DrawThemeText(themeh, 1, state, g, contentsBounds, text, font, flag, measureBounds, False)
+                b = Me.DrawThemeText(themeh, ThemeXP.BP_PARTS.BP_PUSHBUTTON, state, g, contentsBounds, text, font, flag, measureBounds, False)
             End If
         End If
         If b = True Then
@@ -673,11 +673,11 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         Dim textBounds As Rectangle
         Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
         If Me.ThemeSupported Then
-            b = Me.GetThemePartsTrueSize(themeh, 2, state, g, partsSize)
+            b = Me.GetThemePartsTrueSize(themeh, ThemeXP.BP_PARTS.BP_RADIOBUTTON, state, g, partsSize)
         End If
         Dim flag As Integer
         If b = True Then
-            b = Me.DrawThemeParts(themeh, 2, state, g, New Rectangle(bounds.Left, bounds.Top, partsSize.Width, bounds.Height), Nothing, False)
+            b = Me.DrawThemeParts(themeh, ThemeXP.BP_PARTS.BP_RADIOBUTTON, state, g, New Rectangle(bounds.Left, bounds.Top, partsSize.Width, bounds.Height), Nothing, False)
         End If
         ' This is computed even when measuring failed, in which case partsSize is zero; it is only
         ' used when b is True.
@@ -688,7 +688,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
                 flag = ContentAlignmentToDrawTextFlags(textAlign) Or _
                        ThemeXP.DrawTextFlags.SINGLE_LINE Or _
                        ThemeXP.DrawTextFlags.WORD_ELLIPSIS
-                b = Me.DrawThemeText(themeh, 2, state, g, textBounds, text, font, flag, Nothing, False)
+                b = Me.DrawThemeText(themeh, ThemeXP.BP_PARTS.BP_RADIOBUTTON, state, g, textBounds, text, font, flag, Nothing, False)
             End If
         End If
         If b = True Then
@@ -762,11 +762,11 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         Dim textBounds As Rectangle
         Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Button)
         If Me.ThemeSupported Then
-            b = Me.GetThemePartsTrueSize(themeh, 3, state, g, partsSize)
+            b = Me.GetThemePartsTrueSize(themeh, ThemeXP.BP_PARTS.BP_CHECKBOX, state, g, partsSize)
         End If
         Dim flag As Integer
         If b = True Then
-            b = Me.DrawThemeParts(themeh, 3, state, g, New Rectangle(bounds.Left, bounds.Top, partsSize.Width, bounds.Height), Nothing, False)
+            b = Me.DrawThemeParts(themeh, ThemeXP.BP_PARTS.BP_CHECKBOX, state, g, New Rectangle(bounds.Left, bounds.Top, partsSize.Width, bounds.Height), Nothing, False)
         End If
         textBounds = New Rectangle(bounds.Left + partsSize.Width + 4, bounds.Top, bounds.Width - 4 - partsSize.Width, bounds.Height)
         If b = True Then
@@ -775,7 +775,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
                 flag = ContentAlignmentToDrawTextFlags(textAlign) Or _
                        ThemeXP.DrawTextFlags.SINGLE_LINE Or _
                        ThemeXP.DrawTextFlags.WORD_ELLIPSIS
-                b = Me.DrawThemeText(themeh, 3, state, g, textBounds, text, font, flag, Nothing, False)
+                b = Me.DrawThemeText(themeh, ThemeXP.BP_PARTS.BP_CHECKBOX, state, g, textBounds, text, font, flag, Nothing, False)
             End If
         End If
         If b = True Then
@@ -869,7 +869,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         halfHeight = CInt(textSize.Height / 2)
         frameBounds = New Rectangle(bounds.Left, bounds.Top + halfHeight, bounds.Width, bounds.Height - halfHeight)
         If Me.ThemeSupported Then
-            b = Me.DrawThemeParts(themeh, 4, state, g, frameBounds, Nothing, False)
+            b = Me.DrawThemeParts(themeh, ThemeXP.BP_PARTS.BP_GROUPBOX, state, g, frameBounds, Nothing, False)
         End If
         If b = True Then
             ' The caption area starts seven pixels in and is one pixel larger than the measured
@@ -893,7 +893,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
                        ThemeXP.DrawTextFlags.VCENTER Or _
                        ThemeXP.DrawTextFlags.SINGLE_LINE Or _
                        ThemeXP.DrawTextFlags.WORD_ELLIPSIS
-                b = Me.DrawThemeText(themeh, 4, state, g, textBounds, text, font, flag, Nothing, False)
+                b = Me.DrawThemeText(themeh, ThemeXP.BP_PARTS.BP_GROUPBOX, state, g, textBounds, text, font, flag, Nothing, False)
             End If
         End If
         If b = False Then
@@ -975,7 +975,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         Dim contentsBounds As Rectangle
         Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Header)
         If Me.ThemeSupported Then
-            b = Me.DrawThemeParts(themeh, 1, state, g, bounds, contentsBounds, True)
+            b = Me.DrawThemeParts(themeh, ThemeXP.HP_PARTS.HP_HEADERITEM, state, g, bounds, contentsBounds, True)
         End If
         Dim flag As Integer
         Dim measureBounds As Rectangle
@@ -985,7 +985,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
                 flag = ContentAlignmentToDrawTextFlags(textAlign) Or _
                        ThemeXP.DrawTextFlags.SINGLE_LINE Or _
                        ThemeXP.DrawTextFlags.WORD_ELLIPSIS
-                b = Me.DrawThemeText(themeh, 1, state, g, contentsBounds, text, font, flag, measureBounds, True)
+                b = Me.DrawThemeText(themeh, ThemeXP.HP_PARTS.HP_HEADERITEM, state, g, contentsBounds, text, font, flag, measureBounds, True)
                 ' The arrow is drawn only when text was drawn, because its position depends on
                 ' measureBounds.
                 Me.DrawHederSortArrow(g, New Rectangle(measureBounds.Right, measureBounds.Top, bounds.Width - measureBounds.Width - 7, bounds.Height), SortArrow, True)
@@ -1106,7 +1106,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         End If
         glyphBounds = New Rectangle(location, Me.GetTreeviewGlyph(g))
         If Me.ThemeSupported Then
-            b = Me.DrawThemeParts(themeh, 2, glyphState, g, glyphBounds, Nothing, False)
+            b = Me.DrawThemeParts(themeh, ThemeXP.UXGLYPHPARTS.TVP_GLYPH, glyphState, g, glyphBounds, Nothing, False)
         End If
         If b = False Then
             Throw New Exception("Faild DrawThemeTreevieGlyph")
@@ -1143,7 +1143,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
         Dim glyphState As ThemeXP.UxThemeGLYPHStates
         Dim themeh As ThemeHandle = GetThemeHandle(ThemePartsClass.Treeview)
         glyphState = ThemeXP.UxThemeGLYPHStates.GLPS_CLOSED
-        If Me.GetThemePartsTrueSize(themeh, 2, glyphState, g, glyphSize) = False Then
+        If Me.GetThemePartsTrueSize(themeh, ThemeXP.UXGLYPHPARTS.TVP_GLYPH, glyphState, g, glyphSize) = False Then
             Throw New Exception("Faild GetThemeTreeviewGlyph")
         End If
         Return glyphSize

@@ -81,7 +81,7 @@ Namespace ThemeControl
         End If
 
         '背景色を描画
-        Call myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.EDIT, _
+        Call myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Edit, _
                                          ThemeXP.UxThemeEDITStates.EP_EDITTEXT, _
                                          myState, _
                                          g2, _
