@@ -147,12 +147,12 @@ Public Class ThemeTrackBar
         End If
 
         ' 描画開始イベント
-        If nmcdTB.dwDrawStage = CType(CustomDrawDrawStateFlags.CDDS_PREPAINT, Integer) Then
+        If nmcdTB.dwDrawStage = CustomDrawDrawStateFlags.CDDS_PREPAINT Then
             ' Asking for item notifications here is what makes the channel, thumb and tics arrive
             ' later as CDDS_ITEMPREPAINT. Without it the themed drawing below never runs.
             m.Result = CType(CustomDrawReturnFlags.CDRF_NOTIFYITEMDRAW, IntPtr)
 
-        ElseIf nmcdTB.dwDrawStage = CType(CustomDrawDrawStateFlags.CDDS_ITEMPREPAINT, Integer) Then
+        ElseIf nmcdTB.dwDrawStage = CustomDrawDrawStateFlags.CDDS_ITEMPREPAINT Then
             ' 描画せず、自分の描画をWindowsに伝えるフラグ
             Dim overRide As Boolean = False
             Dim g As Graphics = Nothing
@@ -163,21 +163,21 @@ Public Class ThemeTrackBar
                 ' The native rectangle holds edges, not a size. For example, left 10 and right 30
                 ' give a width of 20.
                 Dim rcItem As Rectangle = New Rectangle(New System.Drawing.Point(nmcdTB.rc.left, nmcdTB.rc.top), New Size(nmcdTB.rc.right - nmcdTB.rc.left, nmcdTB.rc.bottom - nmcdTB.rc.top))
-                Dim intState As ThemeXP.UxThemeTRACKBARParts
-                Dim intStyle As ThemeXP.UxThemeTHUMBStates
+                Dim part As ThemeXP.UxThemeTRACKBARParts
+                Dim state As ThemeXP.UxThemeTHUMBStates
                 If (nmcdTB.dwItemSpec.Equals(New IntPtr(CType(TrackBarCustomDraw.TBCD_CHANNEL, Integer)))) Then
-                    intState = ThemeXP.UxThemeTRACKBARParts.TKP_TRACK
+                    part = ThemeXP.UxThemeTRACKBARParts.TKP_TRACK
                     ' トラックバーが垂直の場合は異なるパートを使用する
-                    If (Me.Orientation <> Windows.Forms.Orientation.Horizontal) Then intState = ThemeXP.UxThemeTRACKBARParts.TKP_TRACKVERT
+                    If (Me.Orientation <> Windows.Forms.Orientation.Horizontal) Then part = ThemeXP.UxThemeTRACKBARParts.TKP_TRACKVERT
                     ' The channel is always drawn with state 1, whether the control is enabled,
                     ' focused or pressed.
-                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, intState, 1, g, rcItem)
+                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, part, 1, g, rcItem)
 
                     overRide = True
                 ElseIf (nmcdTB.dwItemSpec.Equals(New IntPtr(CType(TrackBarCustomDraw.TBCD_THUMB, Integer)))) Then
-                    intState = getThumbPartsStyle()
+                    part = getThumbPartsStyle()
 
-                    intStyle = ThemeXP.UxThemeTHUMBStates.TUS_NORMAL
+                    state = ThemeXP.UxThemeTHUMBStates.TUS_NORMAL
                     ' 時々、Mouseオーバーイベントを見逃すので独自で処理する
                     blnThumb = True
                     ' This cached rectangle is the only thumb position the mouse handlers and
@@ -186,18 +186,18 @@ Public Class ThemeTrackBar
                     ' Priority order is disabled, then pressed, then hot, then focused, then
                     ' normal.
                     If (Not Me.Enabled) Then
-                        intStyle = ThemeXP.UxThemeTHUMBStates.TUS_DISABLED
+                        state = ThemeXP.UxThemeTHUMBStates.TUS_DISABLED
                     ElseIf (blnThumbPressed) Then
-                        intStyle = ThemeXP.UxThemeTHUMBStates.TUS_PRESSED
+                        state = ThemeXP.UxThemeTHUMBStates.TUS_PRESSED
                     ElseIf (rectThumb.Contains(PointToClient(Cursor.Position))) Then
-                        intStyle = ThemeXP.UxThemeTHUMBStates.TUS_HOT
+                        state = ThemeXP.UxThemeTHUMBStates.TUS_HOT
                     ElseIf (Me.Focused) Then
-                        intStyle = ThemeXP.UxThemeTHUMBStates.TUS_FOCUSED
+                        state = ThemeXP.UxThemeTHUMBStates.TUS_FOCUSED
                     End If
-                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, CInt(getThumbPartsStyle), CInt(intStyle), g, rcItem)
+                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, getThumbPartsStyle, state, g, rcItem)
                     ' Recording the drawn state lets the mouse handlers skip repainting when the
                     ' state has not changed.
-                    stateLast = intStyle
+                    stateLast = state
 
                     overRide = True
                 ElseIf (nmcdTB.dwItemSpec.Equals(New IntPtr(CType(TrackBarCustomDraw.TBCD_TICS, Integer)))) Then
@@ -231,22 +231,22 @@ Public Class ThemeTrackBar
         ' Hover changes are drawn here straight onto the control instead of waiting for a custom
         ' draw pass. This uses the same ladder as CustomDraw, minus the pressed state.
         If blnThumb Then
-            Dim intStyle As ThemeXP.UxThemeTHUMBStates = ThemeXP.UxThemeTHUMBStates.TUS_NORMAL
+            Dim state As ThemeXP.UxThemeTHUMBStates = ThemeXP.UxThemeTHUMBStates.TUS_NORMAL
             If Not Me.Enabled Then
-                intStyle = ThemeXP.UxThemeTHUMBStates.TUS_DISABLED
+                state = ThemeXP.UxThemeTHUMBStates.TUS_DISABLED
             ElseIf (rectThumb.Contains(PointToClient(Cursor.Position))) Then
-                intStyle = ThemeXP.UxThemeTHUMBStates.TUS_HOT
+                state = ThemeXP.UxThemeTHUMBStates.TUS_HOT
             ElseIf (Me.Focused) Then
-                intStyle = ThemeXP.UxThemeTHUMBStates.TUS_FOCUSED
+                state = ThemeXP.UxThemeTHUMBStates.TUS_FOCUSED
             End If
 
-            If stateLast <> intStyle Then
+            If stateLast <> state Then
                 If myThemePaint.ThemeSupported Then
                     Dim g As Graphics = Me.CreateGraphics
-                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, CInt(getThumbPartsStyle), CInt(intStyle), g, rectThumb)
+                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, getThumbPartsStyle, state, g, rectThumb)
                     g.Dispose()
                 End If
-                stateLast = intStyle
+                stateLast = state
             End If
         End If
 
@@ -287,20 +287,20 @@ Public Class ThemeTrackBar
     Protected Overrides Sub OnMouseLeave(ByVal e As System.EventArgs)
         If blnThumb Then
             ' マウスカーソルが外れた時の処理
-            Dim intStyle As ThemeXP.UxThemeTHUMBStates = ThemeXP.UxThemeTHUMBStates.TUS_NORMAL
+            Dim state As ThemeXP.UxThemeTHUMBStates = ThemeXP.UxThemeTHUMBStates.TUS_NORMAL
             If Not Me.Enabled Then
-                intStyle = ThemeXP.UxThemeTHUMBStates.TUS_DISABLED
+                state = ThemeXP.UxThemeTHUMBStates.TUS_DISABLED
             ElseIf (Me.Focused) Then
-                intStyle = ThemeXP.UxThemeTHUMBStates.TUS_FOCUSED
+                state = ThemeXP.UxThemeTHUMBStates.TUS_FOCUSED
             End If
 
-            If stateLast <> intStyle Then
+            If stateLast <> state Then
                 If myThemePaint.ThemeSupported Then
                     Dim g As Graphics = Me.CreateGraphics
-                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, CInt(getThumbPartsStyle), CInt(intStyle), g, rectThumb)
+                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, getThumbPartsStyle, state, g, rectThumb)
                     g.Dispose()
                 End If
-                stateLast = intStyle
+                stateLast = state
             End If
         End If
 
