@@ -53,18 +53,18 @@ Public Class ThemeComboBox
             ' DC is released at the end.
             Dim hdc As IntPtr = GetWindowDC(Me.Handle)
             Dim g As Graphics = Graphics.FromHdc(hdc)
-            Dim MyNormState As ControlState
+            Dim paintMyState As ControlState
             If Me.Enabled = True Then
-                MyNormState = myState
+                paintMyState = myState
             Else
-                MyNormState = ControlState.Disabled
+                paintMyState = ControlState.Disabled
             End If
             ' The frame is drawn first, then the arrow part (part 1) on top of it inside
             ' dropdownBounds.
             DrawEditFrame(g, dropdownBounds)
 
             Dim comboboxstate As ThemeXP.UxThemeComboBoxStates
-            Select Case MyNormState
+            Select Case paintMyState
                 Case ControlState.Disabled
                     comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_DISABLED
                 Case ControlState.Hot
@@ -93,14 +93,14 @@ Public Class ThemeComboBox
 
         Dim gFrame As Graphics = Graphics.FromImage(bmpFrame)
 
-        Dim MyNormState As ControlState
+        Dim paintMyState As ControlState
         If Me.Enabled = True Then
-            MyNormState = myState
+            paintMyState = myState
         Else
-            MyNormState = ControlState.Disabled
+            paintMyState = ControlState.Disabled
         End If
 
-        Select Case MyNormState
+        Select Case paintMyState
             Case ControlState.Disabled
                 comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_DISABLED
             Case ControlState.Hot

@@ -295,17 +295,17 @@ Namespace ThemeControl
                 DrawEditFrame(g2, b)
 
                 'マウスの描画状態を決定し
-                Dim clIn As ThemeXP.UxThemeComboBoxStates
+                Dim comboboxstate As ThemeXP.UxThemeComboBoxStates
                 ' This mapping must stay in step with the one in DrawEditFrame, or frame and
                 ' button show different states.
                 Select Case paintMyState
-                    Case ControlState.Disabled : clIn = ThemeXP.UxThemeComboBoxStates.CBXS_DISABLED
-                    Case ControlState.Hot : clIn = ThemeXP.UxThemeComboBoxStates.CBXS_HOT
-                    Case ControlState.Normal : clIn = ThemeXP.UxThemeComboBoxStates.CBXS_NORMAL
-                    Case ControlState.Pressed : clIn = ThemeXP.UxThemeComboBoxStates.CBXS_PRESSED
+                    Case ControlState.Disabled : comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_DISABLED
+                    Case ControlState.Hot : comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_HOT
+                    Case ControlState.Normal : comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_NORMAL
+                    Case ControlState.Pressed : comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_PRESSED
                 End Select
                 '描画
-                myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.ComboBox, 1, clIn, g2, b)
+                myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.ComboBox, 1, comboboxstate, g2, b)
 
                 ' Graphics を捨ててもウィンドウの DC は残るので、返す
                 g2.Dispose()
@@ -326,7 +326,7 @@ Namespace ThemeControl
             '              ≡   1.描画状態を決定する  ≡
             '-------------------------------------------------------------------
             'マウスの描画状態を決定し
-            Dim clIn As ThemeXP.UxThemeComboBoxStates
+            Dim comboboxstate As ThemeXP.UxThemeComboBoxStates
 
             Dim paintMyState As ControlState
             If Enabled Then
@@ -335,14 +335,14 @@ Namespace ThemeControl
                 paintMyState = ControlState.Disabled
             End If
             Select Case paintMyState
-                Case ControlState.Disabled : clIn = ThemeXP.UxThemeComboBoxStates.CBXS_DISABLED
-                Case ControlState.Hot : clIn = ThemeXP.UxThemeComboBoxStates.CBXS_HOT
-                Case ControlState.Normal : clIn = ThemeXP.UxThemeComboBoxStates.CBXS_NORMAL
-                Case ControlState.Pressed : clIn = ThemeXP.UxThemeComboBoxStates.CBXS_PRESSED
+                Case ControlState.Disabled : comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_DISABLED
+                Case ControlState.Hot : comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_HOT
+                Case ControlState.Normal : comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_NORMAL
+                Case ControlState.Pressed : comboboxstate = ThemeXP.UxThemeComboBoxStates.CBXS_PRESSED
             End Select
 
             'CBの背景を描画
-            myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.ComboBox, 2, clIn, cg, New Rectangle(0, 0, Width, Height))
+            myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.ComboBox, 2, comboboxstate, cg, New Rectangle(0, 0, Width, Height))
 
             '-------------------------------------------------------------------
             '          ≡   2. 縁取りの幅を四方2ピクセルに設定  ≡
