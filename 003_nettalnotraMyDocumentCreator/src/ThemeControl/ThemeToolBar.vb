@@ -204,7 +204,7 @@ Public Class ThemeToolBar
                 Try
                     g = Graphics.FromHdc(nmcd.nmcd.hdc)
 
-                    Dim rbut As New Rectangle( _
+                    Dim rcItem As New Rectangle( _
                      New System.Drawing.Point(nmcd.nmcd.rc.left, nmcd.nmcd.rc.top), _
                      New System.Drawing.Size(nmcd.nmcd.rc.right - _
                      nmcd.nmcd.rc.left, _
@@ -217,102 +217,102 @@ Public Class ThemeToolBar
                     Dim btn As ToolBarButton = Nothing
 
                     For Each c As ToolBarButton In Me.Buttons
-                        If c.Rectangle.Equals(rbut) Then
+                        If c.Rectangle.Equals(rcItem) Then
                             btn = c
                             Exit For
                         End If
                     Next
 
                     If Not btn Is Nothing Then
-                        Dim DDB As Boolean = False
-                        Dim rDropDown As Rectangle
+                        Dim blnDropDown As Boolean = False
+                        Dim rcDropDown As Rectangle
                         If btn.Style = ToolBarButtonStyle.DropDownButton _
-                            Then DDB = True
+                            Then blnDropDown = True
                         ' The last 13 pixels of a drop-down button are the arrow, e.g. a 36-pixel
                         ' button gives a 23-pixel body and an arrow at Left + 23.
-                        If DDB Then
-                            rbut.Width = rbut.Width - 13
+                        If blnDropDown Then
+                            rcItem.Width = rcItem.Width - 13
 
-                            rDropDown = _
-                             New Rectangle(New System.Drawing.Point(rbut.Left + rbut. _
-                             Width, rbut.Top), New Size(13, rbut.Height))
+                            rcDropDown = _
+                             New Rectangle(New System.Drawing.Point(rcItem.Left + rcItem. _
+                             Width, rcItem.Top), New Size(13, rcItem.Height))
                         End If
 
-                        Dim st As CustomDrawItemState = CType( _
+                        Dim itemState As CustomDrawItemState = CType( _
                          nmcd.nmcd.uItemState, CustomDrawItemState)
 
                         ' The Select matches uItemState exactly: CDIS_HOT alone, CDIS_CHECKED
                         ' alone, or exactly both. Any other combination, such as hot plus focus,
                         ' falls to Case Else, where only CDIS_SELECTED is tested.
-                        Select Case st
+                        Select Case itemState
                             Case CustomDrawItemState.CDIS_HOT
-                                If DDB Then
+                                If blnDropDown Then
                                     ' While the left button is held over the arrow, the arrow gets
                                     ' a different state from the body.
-                                    If rDropDown.Contains(PointToClient( _
+                                    If rcDropDown.Contains(PointToClient( _
                                      Me.MousePosition)) And Control. _
                                      MouseButtons = Windows.Forms. _
                                      MouseButtons.Left Then
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rbut)
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rDropDown)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rcItem)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rcDropDown)
                                         End With
                                     Else
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rbut)
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rDropDown)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rcItem)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rcDropDown)
                                         End With
                                     End If
                                 Else
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rbut)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_HOT, g, rcItem)
                                     End With
                                 End If
                             Case CustomDrawItemState.CDIS_CHECKED
-                                If DDB Then
+                                If blnDropDown Then
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_CHECKED, g, rbut)
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_CHECKED, g, rDropDown)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_CHECKED, g, rcItem)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_CHECKED, g, rcDropDown)
                                     End With
                                 Else
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_CHECKED, g, rbut)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_CHECKED, g, rcItem)
                                     End With
                                 End If
                             Case CustomDrawItemState.CDIS_CHECKED Or _
                              CustomDrawItemState.CDIS_HOT
-                                If DDB Then
+                                If blnDropDown Then
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, g, rbut)
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, g, rDropDown)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, g, rcItem)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, g, rcDropDown)
                                     End With
                                 Else
                                     With myThemePaint
-                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, g, rbut)
+                                        .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED, g, rcItem)
                                     End With
                                 End If
                             Case Else
-                                If (0 < (st And CustomDrawItemState. _
+                                If (0 < (itemState And CustomDrawItemState. _
                                  CDIS_SELECTED)) Then
-                                    If DDB Then
+                                    If blnDropDown Then
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rbut)
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rDropDown)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rcItem)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rcDropDown)
                                         End With
                                     Else
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rbut)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_PRESSED, g, rcItem)
                                         End With
                                     End If
                                 Else
-                                    If DDB Then
+                                    If blnDropDown Then
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rbut)
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rDropDown)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rcItem)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rcDropDown)
                                         End With
                                     Else
                                         With myThemePaint
-                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rbut)
+                                            .DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_BUTTON, ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rcItem)
                                         End With
                                     End If
                                 End If
@@ -320,9 +320,9 @@ Public Class ThemeToolBar
 
                         'Imageリストの取得とイメージのサイズ決定
                         Dim bmp As Bitmap = Nothing
-                        Dim rImage As New Rectangle
+                        Dim rcIcon As New Rectangle
 
-                        ' An index outside the ImageList draws no image, but rImage still takes
+                        ' An index outside the ImageList draws no image, but rcIcon still takes
                         ' the list's image size. The caption is then laid out around that size.
                         If Not Me.ImageList Is Nothing Then
                             If (btn.ImageIndex >= 0) _
@@ -332,7 +332,7 @@ Public Class ThemeToolBar
                                  ImageIndex), Bitmap)
                             End If
 
-                            rImage.Size = Me.ImageList.ImageSize
+                            rcIcon.Size = Me.ImageList.ImageSize
                         End If
 
                         'イメージの位置決定
@@ -341,33 +341,33 @@ Public Class ThemeToolBar
                                 ' With Right alignment, the image sits 5 pixels in and is centred
                                 ' vertically. CInt rounds halves to even, e.g. height 23 and image
                                 ' 16 give 3.5, which becomes 4.
-                                rImage.Location = New System.Drawing.Point(rbut.Left + _
-                                 5, CInt(((rbut.Height - rImage.Height) / _
-                                 2) + rbut.Top))
+                                rcIcon.Location = New System.Drawing.Point(rcItem.Left + _
+                                 5, CInt(((rcItem.Height - rcIcon.Height) / _
+                                 2) + rcItem.Top))
                             Case ToolBarTextAlign.Underneath
                                 ' With Underneath alignment, the image is centred horizontally, 3
                                 ' pixels below the top.
-                                rImage.Location = New System.Drawing.Point(CInt(((rbut.Width - _
-                                 rImage.Width) / 2) + rbut.Left), rbut. _
+                                rcIcon.Location = New System.Drawing.Point(CInt(((rcItem.Width - _
+                                 rcIcon.Width) / 2) + rcItem.Left), rcItem. _
                                  Top + 3)
                         End Select
 
                         ' Shift the image one pixel right and down on selected or checked buttons
                         ' so they look pressed.
-                        If (0 < (st And CustomDrawItemState.CDIS_SELECTED) _
-                            OrElse 0 < (st And CustomDrawItemState.CDIS_CHECKED)) _
+                        If (0 < (itemState And CustomDrawItemState.CDIS_SELECTED) _
+                            OrElse 0 < (itemState And CustomDrawItemState.CDIS_CHECKED)) _
                             Then
-                            rImage.Offset(1, 1)
+                            rcIcon.Offset(1, 1)
                         End If
 
                         'イメージの描画
                         If Not bmp Is Nothing Then
                             If btn.Enabled Then
-                                g.DrawImage(bmp, rImage)
+                                g.DrawImage(bmp, rcIcon)
                             Else
                                 ' Only X and Y are passed, so a disabled image is drawn at its own
-                                ' size rather than at rImage's.
-                                ControlPaint.DrawImageDisabled(g, bmp, rImage.X, rImage.Y, Color. _
+                                ' size rather than at rcIcon's.
+                                ControlPaint.DrawImageDisabled(g, bmp, rcIcon.X, rcIcon.Y, Color. _
                                  Transparent)
                             End If
                             ' ImageList は描くたびに新しい複製を返すので、ここで解放する
@@ -376,35 +376,35 @@ Public Class ThemeToolBar
 
                         'テキストの描画
                         If Not btn.Text = "" Then
-                            Dim rText As New Rectangle
-                            Dim strFormat As ContentAlignment
+                            Dim rcText As New Rectangle
+                            Dim alignText As ContentAlignment
 
                             Select Case Me.TextAlign
                                 Case ToolBarTextAlign.Right
                                     ' The caption sits right of the image, e.g. a button 75 wide
                                     ' with a 16-pixel image gives width 75 - 16 - 10 = 49.
-                                    rText.Location = rImage.Location
-                                    rText.Offset(rImage.Width, 0)
-                                    rText.Size = New Size(rbut.Width - _
-                                     rImage.Width - 10, rImage.Height)
-                                    strFormat = ContentAlignment. _
+                                    rcText.Location = rcIcon.Location
+                                    rcText.Offset(rcIcon.Width, 0)
+                                    rcText.Size = New Size(rcItem.Width - _
+                                     rcIcon.Width - 10, rcIcon.Height)
+                                    alignText = ContentAlignment. _
                                      MiddleCenter
                                 Case ToolBarTextAlign.Underneath
                                     ' The caption sits under the image, bottom-aligned, with
                                     ' height equal to the button height minus the image height
                                     ' minus 5.
-                                    rText.Location = New System.Drawing.Point(rbut.Left, _
-                                     rImage.Top)
-                                    rText.Offset(0, rImage.Height)
-                                    If (0 < (st And CustomDrawItemState. _
-                                        CDIS_SELECTED) OrElse 0 < (st And _
+                                    rcText.Location = New System.Drawing.Point(rcItem.Left, _
+                                     rcIcon.Top)
+                                    rcText.Offset(0, rcIcon.Height)
+                                    If (0 < (itemState And CustomDrawItemState. _
+                                        CDIS_SELECTED) OrElse 0 < (itemState And _
                                         CustomDrawItemState. _
                                         CDIS_CHECKED)) Then
-                                        rText.Offset(1, 0)
+                                        rcText.Offset(1, 0)
                                     End If
-                                    rText.Size = New Size(rbut.Width, _
-                                     rbut.Height - rImage.Height - 5)
-                                    strFormat = ContentAlignment. _
+                                    rcText.Size = New Size(rcItem.Width, _
+                                     rcItem.Height - rcIcon.Height - 5)
+                                    alignText = ContentAlignment. _
                                      BottomCenter
                             End Select
 
@@ -413,22 +413,22 @@ Public Class ThemeToolBar
                             Dim pState As ThemeXP.UxThemeToolBarStates = ThemeXP. _
                                 UxThemeToolBarStates.TS_NORMAL
 
-                            If (st And CustomDrawItemState.CDIS_HOT) > 0 Then
+                            If (itemState And CustomDrawItemState.CDIS_HOT) > 0 Then
                                 pState = ThemeXP.UxThemeToolBarStates.TS_HOT
                             End If
 
-                            If (st And CustomDrawItemState.CDIS_DISABLED) > 0 _
+                            If (itemState And CustomDrawItemState.CDIS_DISABLED) > 0 _
                                  Then
                                 pState = ThemeXP.UxThemeToolBarStates.TS_DISABLED
                             End If
 
-                            If (st And CustomDrawItemState.CDIS_CHECKED) > 0 _
-                             OrElse 0 < (st And CustomDrawItemState. _
+                            If (itemState And CustomDrawItemState.CDIS_CHECKED) > 0 _
+                             OrElse 0 < (itemState And CustomDrawItemState. _
                              CDIS_SELECTED) Then
                                 pState = ThemeXP.UxThemeToolBarStates.TS_PRESSED
                             End If
 
-                            myThemePaint.DrawThemeText(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, pState, g, rText, btn.Text, Me.Font, strFormat)
+                            myThemePaint.DrawThemeText(ThemeControlPaint.ThemePartsClass.Toolbar, ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, pState, g, rcText, btn.Text, Me.Font, alignText)
                         End If
 
                         ' This is set only after the body, image and caption are drawn. An
