@@ -26,7 +26,7 @@ Public Class PropertyList
         ' The autocomplete is attached to the text box handle, so this must run after
         ' InitializeComponent has created txtEdit.
         myAutoComp = New ManuallyAutoComplete(Me.txtEdit.Handle)
-        Me.myAutoComp.Options = CType(ManuallyAutoComplete.AutoCompleteOptions.SuggestAppend, ManuallyAutoComplete.AutoCompleteOptions)
+        Me.myAutoComp.Options = ManuallyAutoComplete.AutoCompleteOptions.SuggestAppend
 
         InitializeColorName()
 

@@ -45,10 +45,10 @@ Public Class ThemeLabel
         Description("テキストのレンダリング モードを取得または設定します。")> _
     Public Property TextRenderingHint() As Drawing.Text.TextRenderingHint
         Get
-            Return CType(myTextRenderingHint, Drawing.Text.TextRenderingHint)
+            Return myTextRenderingHint
         End Get
         Set(ByVal Value As Drawing.Text.TextRenderingHint)
-            myTextRenderingHint = CType(Value, Drawing.Text.TextRenderingHint)
+            myTextRenderingHint = Value
             Me.Invalidate()
         End Set
     End Property

@@ -142,7 +142,7 @@ Public Class ThemeTrackBar
         Dim nmcdTB As NMCUSTOMDRAW = CType(m.GetLParam(GetType(NMCUSTOMDRAW)), NMCUSTOMDRAW)
 
         ' イベントの発信元が自分か確認する
-        If CType(nmcdTB.hdr.hwndFrom, IntPtr) <> Handle Then
+        If nmcdTB.hdr.hwndFrom <> Handle Then
             Return
         End If
 

@@ -191,7 +191,7 @@ Namespace ThemeControl
                 image = CType(Me.ImageList.Images(Me.ImageIndex), Bitmap)
             End If
 
-            myThemePaint.DrawCheckBox(pevent.Graphics, New Rectangle(0, 0, Me.Width, Me.Height), state, Me.Focused, Me.Text, Me.Font, CType(Me.TextAlign, ContentAlignment), image, CType(Me.ImageAlign, ContentAlignment))
+            myThemePaint.DrawCheckBox(pevent.Graphics, New Rectangle(0, 0, Me.Width, Me.Height), state, Me.Focused, Me.Text, Me.Font, Me.TextAlign, image, Me.ImageAlign)
 
         End Sub
 
