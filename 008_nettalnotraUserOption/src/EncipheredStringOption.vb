@@ -20,7 +20,7 @@ Public NotInheritable Class EncipheredStringOption
     ' overriding LoadSetting runs.
     MyBase.New(appsec)
     KeyName = key
-    DefualtValue = defaultValue
+    Me.DefaultValue = defaultValue
     Me.WriteInValueChangedOnly = WriteInValueChangedOnly
     strKeyString = EncKey
     strIVString = EncIV

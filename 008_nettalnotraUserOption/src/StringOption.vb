@@ -21,7 +21,7 @@ Public Class StringOption
                  Optional ByVal WriteInValueChangedOnly As Boolean = True)
     MyBase.New(appsec, key)
     Me.WriteInValueChangedOnly = WriteInValueChangedOnly
-    Me.DefualtValue = defaultValue
+    Me.DefaultValue = defaultValue
     LoadSetting()
   End Sub
 
@@ -80,7 +80,7 @@ Public Class StringOption
     End Set
   End Property
 
-  Public Property DefualtValue() As String
+  Public Property DefaultValue() As String
     Get
       Return strDefault
     End Get

@@ -895,7 +895,7 @@ Public Class StringOption : Inherits UserOptionBase
 
 		' The default must be set before loading, since it is the fallback returned when the key
 		' is missing.
-		Me.DefualtValue = defaultValue
+		Me.DefaultValue = defaultValue
 		Me.LoadSetting(True)
 
 	End Sub
@@ -977,7 +977,7 @@ Public Class StringOption : Inherits UserOptionBase
 	''' <value>既定の文字列を表す 文字列です。</value>
 	''' <returns>既定の文字列を表す 文字列です。</returns>
 	''' <remarks></remarks>
-	Public Property DefualtValue() As String
+	Public Property DefaultValue() As String
 		Get
 			Return Me.strDefault
 		End Get
@@ -1025,7 +1025,7 @@ Public NotInheritable Class EncipheredStringOption : Inherits StringOption
 		MyBase.New(appsec)
 
 		Me.KeyName = key
-		Me.DefualtValue = defaultValue
+		Me.DefaultValue = defaultValue
 		Me.WriteInValueChangedOnly = WriteInValueChangedOnly
 
 		Me.strKeyString = EncKey
