@@ -279,7 +279,7 @@ Public Class PropertyList
 
         intViewIndex = 0
 
-        ' colCategoryClose and blnOtehrsClose are not reset, so a category added again after Clear
+        ' colCategoryClose and blnOthersClose are not reset, so a category added again after Clear
         ' keeps its last collapsed state.
         colItem.Clear()
         colCategory.Clear()
@@ -314,11 +314,11 @@ Public Class PropertyList
 #End Region
 
 #Region "公開プロパティ(表示設定)"
-    Protected blnCategtoryClass As Boolean = True
+    Protected blnCategoryClass As Boolean = True
     <System.ComponentModel.Category("表示"), System.ComponentModel.Description("カテゴリ分類表示をするか？を設定・取得します。"), System.ComponentModel.DefaultValue(GetType(Boolean), "True")> _
     Public Overridable Property CategoryClassification() As Boolean
         Get
-            Return blnCategtoryClass
+            Return blnCategoryClass
         End Get
         Set(ByVal Value As Boolean)
             DoneTextBoxEdit(True)
@@ -341,7 +341,7 @@ Public Class PropertyList
 
             intViewIndex = 0
 
-            blnCategtoryClass = Value
+            blnCategoryClass = Value
 
             refreshViewItem()
 
@@ -499,7 +499,7 @@ setvalueend:
     Protected colOthersItem As New ArrayList
     Protected strOthersCategoryName As String = "その他"
     Protected colCategoryClose As New Hashtable
-    Protected blnOtehrsClose As Boolean
+    Protected blnOthersClose As Boolean
     ''' <summary>
     ''' The rows on screen are category title Strings mixed with item objects. intViewIndex (first
     ''' visible row) and intSelectedIndex (-1 for none) index this list, not colItem.
@@ -524,11 +524,11 @@ setvalueend:
     ''' a copy of colItem with no titles.
     ''' </summary>
     Protected Overridable Sub refreshViewItem()
-        If blnCategtoryClass = True Then
+        If blnCategoryClass = True Then
             colViewItem = New ArrayList
             If colOthersItem.Count > 0 Then
                 colViewItem.Add(strOthersCategoryName)
-                If blnOtehrsClose = False Then
+                If blnOthersClose = False Then
                     Dim en As IEnumerator = colOthersItem.GetEnumerator()
                     Do While en.MoveNext()
                         colViewItem.Add(en.Current)
@@ -624,7 +624,7 @@ setvalueend:
             For iLi = 0 To iVi - 1
                 If iLi + Me.intViewIndex > Me.colViewItem.Count - 1 Then Exit For
                 '線付加
-                If Me.blnCategtoryClass = True Then
+                If Me.blnCategoryClass = True Then
                     ' In category mode rows start at x = 15, which leaves the 14 px glyph column
                     ' on the left. The glyph is drawn at x = 4.
                     .DrawRectangle(penG, New Rectangle(15, 1 + iLi * Me.intLineHeight, rw - 1 - GlyphSpaceWidth, Me.intLineHeight))
@@ -637,14 +637,14 @@ setvalueend:
                     Dim pi As IPropertyItem = CType(itm, IPropertyItem)
                     '項目名(左寄)
                     Dim rctN As RectangleF
-                    If Me.blnCategtoryClass Then
+                    If Me.blnCategoryClass Then
                         rctN = New RectangleF(16, iLi * Me.intLineHeight + 3, Me.intNameWidth, Me.intLineHeight - 3)
                     Else
                         rctN = New RectangleF(2, iLi * Me.intLineHeight + 3, GlyphSpaceWidth + Me.intNameWidth, Me.intLineHeight - 3)
                     End If
                     Dim rctBg As RectangleF
                     If iLi + Me.intViewIndex = intSelectedIndex Then
-                        If Me.blnCategtoryClass Then
+                        If Me.blnCategoryClass Then
                             rctBg = New RectangleF(16, iLi * Me.intLineHeight + 2, Me.intNameWidth, Me.intLineHeight - 1)
                         Else
                             rctBg = New RectangleF(2, iLi * Me.intLineHeight + 2, GlyphSpaceWidth + Me.intNameWidth, Me.intLineHeight - 1)
@@ -687,7 +687,7 @@ setvalueend:
                             ' other title is the others title.
                             blnOpened = Not CType(Me.colCategoryClose.Item(itm.ToString), Boolean)
                         Else
-                            blnOpened = Me.blnOtehrsClose = False
+                            blnOpened = Me.blnOthersClose = False
                         End If
                         Me.myThemePaint.DrawTreeviewGlyph(e.Graphics, New Point(4, 1 + iLi * Me.intLineHeight + 2), blnOpened)
                         Dim rct As New RectangleF(16, iLi * Me.intLineHeight + 3, rw - GlyphSpaceWidth, Me.intLineHeight - 3)
@@ -866,7 +866,7 @@ setvalueend:
                 If Me.colCategory.ContainsKey(strName) Then
                     Me.colCategoryClose.Item(strName) = Not CType(Me.colCategoryClose.Item(strName), Boolean)
                 Else
-                    Me.blnOtehrsClose = Not Me.blnOtehrsClose
+                    Me.blnOthersClose = Not Me.blnOthersClose
                 End If
                 refreshViewItem()
             End If
@@ -928,7 +928,7 @@ setvalueend:
                         If Me.colCategory.ContainsKey(strName) Then
                             Me.colCategoryClose.Item(strName) = Not CType(Me.colCategoryClose.Item(strName), Boolean)
                         Else
-                            Me.blnOtehrsClose = Not Me.blnOtehrsClose
+                            Me.blnOthersClose = Not Me.blnOthersClose
                         End If
                         refreshViewItem()
                         Me.Refresh()
@@ -1156,7 +1156,7 @@ setvalueend:
             Dim posX As Integer = e.X + Me.picSplitArea.Left
             Dim intAfterSplitW As Integer
             Dim intViewW As Integer = 0
-            If Me.blnCategtoryClass = True Then
+            If Me.blnCategoryClass = True Then
                 intViewW += GlyphSpaceWidth
             End If
             intAfterSplitW = Me.picSplit.Width

@@ -41,7 +41,7 @@ Public Class ManuallyAutoComplete
     ''' <summary>
     ''' Captured once at construction; Apply always binds to this value.
     ''' </summary>
-    Protected intptrEditHadle As IntPtr
+    Protected intptrEditHandle As IntPtr
     Protected myAutoCompleteOptions As AutoCompleteOptions = AutoCompleteOptions.AutoSuggest Or AutoCompleteOptions.AutoAppend
 
     Protected objListSource = Nothing
@@ -52,15 +52,15 @@ Public Class ManuallyAutoComplete
     Protected colListCustom As ArrayList = Nothing
 
     Public Sub New(ByRef edithandle As IntPtr)
-        intptrEditHadle = edithandle
+        intptrEditHandle = edithandle
     End Sub
 
     Public Sub New(ByRef textbox As System.Windows.Forms.TextBox)
-        intptrEditHadle = textbox.Handle
+        intptrEditHandle = textbox.Handle
     End Sub
 
     Public Sub New(ByRef combobox As System.Windows.Forms.ComboBox)
-        intptrEditHadle = ShellAutoComplete.GetComboBoxEditAreaHandle(combobox)
+        intptrEditHandle = ShellAutoComplete.GetComboBoxEditAreaHandle(combobox)
     End Sub
 
     Public Property Options() As AutoCompleteOptions
@@ -120,7 +120,7 @@ Public Class ManuallyAutoComplete
         If objListSource Is Nothing Then Exit Sub
         Dim myAutoComplete As IAutoComplete2 = GetAutoComplete()
         ' Init must come before SetOptions and Enable.
-        myAutoComplete.Init(intptrEditHadle, objListSource, "", "")
+        myAutoComplete.Init(intptrEditHandle, objListSource, "", "")
         myAutoComplete.SetOptions(myAutoCompleteOptions)
         Dim enableInt As Integer = 0
         If enable Then

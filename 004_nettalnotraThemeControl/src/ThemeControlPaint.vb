@@ -1492,7 +1492,7 @@ Public Class ThemeControlPaint
                 ' The sort arrow area starts at the right edge of the measured text and takes the
                 ' rest of the item less 7 pixels. It is only drawn when there is text, because
                 ' txtbound comes from the text extent.
-                DrawHederSortArrow(g,
+                DrawHeaderSortArrow(g,
                                    New Rectangle(txtbound.Right, _
                                                  txtbound.Top, _
                                                  bounds.Width - txtbound.Width - 7, _
@@ -1556,7 +1556,7 @@ Public Class ThemeControlPaint
                                                      contentsBounds.Top, _
                                                      CInt(contentsBounds.Width - textSize.Width - 2), _
                                                      contentsBounds.Height)
-                DrawHederSortArrow(g,
+                DrawHeaderSortArrow(g,
                                arrowBounds,
                                SortArrow, _
                                False)
@@ -1565,7 +1565,7 @@ Public Class ThemeControlPaint
         End If
     End Sub
 
-    Public Sub DrawHederSortArrow(ByVal g As Graphics,
+    Public Sub DrawHeaderSortArrow(ByVal g As Graphics,
                                   ByVal bounds As Rectangle,
                                   ByVal SortArrow As HeaderSortArrow,
                                   Optional ByVal HighQuality As Boolean = False)

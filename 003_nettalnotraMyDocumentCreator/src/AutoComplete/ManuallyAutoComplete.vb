@@ -49,7 +49,7 @@ Namespace AutoComplete
         Public Shared GUID_ACLMulti = New Guid("{00BB2765-6A77-11D0-A535-00C04FD7D062}")
         Public Shared GUID_ACLCustomMRU = New Guid("{6935DB93-21E8-4CCC-BEB9-9fE3C77A297A}")
 
-        Protected intptrEditHadle As IntPtr
+        Protected intptrEditHandle As IntPtr
         ''' <summary>
         ''' The default is AutoSuggest Or AutoAppend, which is &amp;H3.
         ''' </summary>
@@ -67,15 +67,15 @@ Namespace AutoComplete
         ''' The handle is captured here, and Apply binds to this value later.
         ''' </summary>
         Public Sub New(ByRef edithandle As IntPtr)
-            intptrEditHadle = edithandle
+            intptrEditHandle = edithandle
         End Sub     ' 編集可能コントロールの操作用ハンドル
 
         Public Sub New(ByRef textbox As TextBox)
-            intptrEditHadle = textbox.Handle
+            intptrEditHandle = textbox.Handle
         End Sub     ' Simple TextBox
 
         Public Sub New(ByRef combobox As ComboBox)
-            intptrEditHadle = ShellAutoComplete.GetComboBoxEditAreaHandle( _
+            intptrEditHandle = ShellAutoComplete.GetComboBoxEditAreaHandle( _
                                                   combobox)
         End Sub     ' Combo Box
 
@@ -141,7 +141,7 @@ Namespace AutoComplete
             ' The two empty strings are the registry key path and the quick-complete format of
             ' IAutoComplete2.Init.
             AutoComplete.Init( _
-                intptrEditHadle, _
+                intptrEditHandle, _
                 objListSource, _
                 "", _
                 "")

@@ -288,7 +288,7 @@ Public Class PropertyList
 
     ''' <summary>
     ''' The pending edit is committed before the items go. Collapse states in colCategoryClose and
-    ''' blnOtehrsClose are kept, so a category name added again keeps its old state.
+    ''' blnOthersClose are kept, so a category name added again keeps its old state.
     ''' </summary>
     Public Overridable Sub Clear()
 
@@ -332,12 +332,12 @@ Public Class PropertyList
         End Try
     End Function
 
-    Protected blnCategtoryClass As Boolean = True
+    Protected blnCategoryClass As Boolean = True
 
     <Description("カテゴリ分類表示をするか？を設定・取得します。"), DefaultValue(GetType(Boolean), "True"), Category("表示")> _
     Public Overridable Property CategoryClassification() As Boolean
         Get
-            Return blnCategtoryClass
+            Return blnCategoryClass
         End Get
         Set(ByVal Value As Boolean)
 
@@ -357,7 +357,7 @@ Public Class PropertyList
             intSelectedIndex = -1
             intViewIndex = 0
 
-            blnCategtoryClass = Value
+            blnCategoryClass = Value
 
             refreshViewItem()
 
@@ -520,7 +520,7 @@ Public Class PropertyList
     ' 描写用アイテムの抽出
     Protected Overridable Sub refreshViewItem()
 
-        If blnCategtoryClass Then
+        If blnCategoryClass Then
 
             Dim de As DictionaryEntry
             Dim ie, ie2 As IEnumerator
@@ -532,7 +532,7 @@ Public Class PropertyList
             If colOthersItem.Count > 0 Then
                 colViewItem.Add(strOthersCategoryName)
                 ' 閉じているか？
-                If Not blnOtehrsClose Then
+                If Not blnOthersClose Then
                     ie2 = colOthersItem.GetEnumerator
                     Do While ie2.MoveNext
                         colViewItem.Add(ie2.Current)
@@ -660,7 +660,7 @@ Public Class PropertyList
             If i + intViewIndex > colViewItem.Count - 1 Then Exit For
 
             '一級分類枠
-            If blnCategtoryClass Then
+            If blnCategoryClass Then
                 ' In category mode the first 15 pixels stay free for the expand glyph.
                 ig.DrawRectangle(colorPen, New Rectangle(15, 1 + (i * intLineHeight), intWidth - 1 - GlyphSpaceWidth, intLineHeight))
             Else
@@ -678,14 +678,14 @@ Public Class PropertyList
                 ' 項目
 
                 Dim rct As RectangleF
-                If blnCategtoryClass Then
+                If blnCategoryClass Then
                     rct = New RectangleF(16, i * intLineHeight + 1 + 2, intNameWidth, intLineHeight - 3)
                 Else
                     rct = New RectangleF(2, i * intLineHeight + 1 + 2, GlyphSpaceWidth + intNameWidth, intLineHeight - 3)
                 End If
                 If i + intViewIndex = intSelectedIndex Then
                     Dim rctBG As RectangleF
-                    If blnCategtoryClass Then
+                    If blnCategoryClass Then
                         rctBG = New RectangleF(16, i * intLineHeight + 1 + 1, intNameWidth, intLineHeight - 1)
                     Else
                         rctBG = New RectangleF(2, i * intLineHeight + 1 + 1, GlyphSpaceWidth + intNameWidth, intLineHeight - 1)
@@ -737,11 +737,11 @@ Public Class PropertyList
                     Dim blnCategoryClose As Boolean
 
                     ' A heading name not found in colCategory is the others heading, whose state
-                    ' is blnOtehrsClose. The glyph is passed True when the category is expanded.
+                    ' is blnOthersClose. The glyph is passed True when the category is expanded.
                     If colCategory.ContainsKey(obj.ToString) Then
                         blnCategoryClose = Not CType(colCategoryClose.Item(obj.ToString), Boolean)
                     Else
-                        blnCategoryClose = Not blnOtehrsClose
+                        blnCategoryClose = Not blnOthersClose
                     End If
 
                     ' トグルの「たたみ」「展開」状態
@@ -919,7 +919,7 @@ Public Class PropertyList
                 If colCategory.ContainsKey(strCategoryName) Then
                     colCategoryClose.Item(strCategoryName) = Not CType(colCategoryClose.Item(strCategoryName), Boolean)
                 Else
-                    blnOtehrsClose = Not blnOtehrsClose
+                    blnOthersClose = Not blnOthersClose
                 End If
 
                 refreshViewItem()
@@ -982,7 +982,7 @@ Public Class PropertyList
                         If colCategory.ContainsKey(strCategoryName) Then
                             colCategoryClose.Item(strCategoryName) = Not CType(colCategoryClose.Item(strCategoryName), Boolean)
                         Else
-                            blnOtehrsClose = Not blnOtehrsClose
+                            blnOthersClose = Not blnOthersClose
                         End If
 
                         refreshViewItem()
@@ -1258,7 +1258,7 @@ Public Class PropertyList
     ''' Collapsed state: colCategoryClose maps a category name to True when that category is
     ''' collapsed.
     ''' </summary>
-    Protected blnOtehrsClose As Boolean
+    Protected blnOthersClose As Boolean
     Protected colCategoryClose As New Collections.Hashtable
 
     ''' <summary>
@@ -1276,7 +1276,7 @@ Public Class PropertyList
             Dim intNewSplitAreaX As Integer = e.X + picSplitArea.Left
             ' 動作最小限度
             Dim intMinimumSpaceWidth As Integer = 0
-            If blnCategtoryClass Then intMinimumSpaceWidth += GlyphSpaceWidth
+            If blnCategoryClass Then intMinimumSpaceWidth += GlyphSpaceWidth
             ' 動作最大限度
             Dim intMaximumSpaceWidth As Integer
             intMaximumSpaceWidth = picSplit.Width

@@ -988,7 +988,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
                 b = Me.DrawThemeText(themeh, ThemeXP.HP_PARTS.HP_HEADERITEM, state, g, contentsBounds, text, font, flag, measureBounds, True)
                 ' The arrow is drawn only when text was drawn, because its position depends on
                 ' measureBounds.
-                Me.DrawHederSortArrow(g, New Rectangle(measureBounds.Right, measureBounds.Top, bounds.Width - measureBounds.Width - 7, bounds.Height), SortArrow, True)
+                Me.DrawHeaderSortArrow(g, New Rectangle(measureBounds.Right, measureBounds.Top, bounds.Width - measureBounds.Width - 7, bounds.Height), SortArrow, True)
             End If
         End If
         If b = False Then
@@ -1027,7 +1027,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
                 ' and is 58 wide.
                 textSize = g.MeasureString(text, font, New SizeF(contentsBounds.Width, contentsBounds.Height))
                 arrowBounds = New Rectangle(CInt(contentsBounds.Left + textSize.Width), contentsBounds.Top, CInt(contentsBounds.Width - textSize.Width - 2), contentsBounds.Height)
-                Me.DrawHederSortArrow(g, arrowBounds, SortArrow, False)
+                Me.DrawHeaderSortArrow(g, arrowBounds, SortArrow, False)
             End If
         End If
     End Sub
@@ -1035,7 +1035,7 @@ System.Security.Permissions.StrongNameIdentityPermission(System.Security.Permiss
     ''' Draws a 7 by 7 triangle eight pixels right of bounds left, centred vertically, clipped to
     ''' bounds. The caller's clip is restored afterwards.
     ''' </summary>
-    Public Sub DrawHederSortArrow(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal SortArrow As HeaderSortArrow, Optional ByVal HighQuality As Boolean = False)
+    Public Sub DrawHeaderSortArrow(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal SortArrow As HeaderSortArrow, Optional ByVal HighQuality As Boolean = False)
         If SortArrow = HeaderSortArrow.None Then
             Exit Sub
         End If
