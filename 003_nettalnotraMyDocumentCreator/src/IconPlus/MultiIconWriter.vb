@@ -565,7 +565,7 @@ Public Class MultiIconWriter
 
     End Sub
 
-    Private Function CreatVistaPngSaveData() As ICONDIRENTRY
+    Private Function CreateVistaPngSaveData() As ICONDIRENTRY
         If vistaPngImage Is Nothing Then
             Return Nothing
         End If
@@ -771,7 +771,7 @@ Public Class MultiIconWriter
         Next
 
         If vistaPngImage IsNot Nothing Then
-            Dim ico As ICONDIRENTRY = CreatVistaPngSaveData()
+            Dim ico As ICONDIRENTRY = CreateVistaPngSaveData()
             ico.dwImageOffset = entryPos
             entryPos += ico.dwBytesInRes
             If blnFineThumbnail Then

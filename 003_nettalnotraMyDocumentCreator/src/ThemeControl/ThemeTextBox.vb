@@ -104,10 +104,10 @@ Namespace ThemeControl
         myBorderDraw.Union(New Rectangle(Me.Width - myBorderSize.Width, 0, myBorderSize.Width, Me.Height))
 
         '19は縦のスクロールバーの幅
-        Dim myScrolBarDraw As New Rectangle(Me.Width - 19, 1, 19, Me.Height - 2)
+        Dim myScrollBarDraw As New Rectangle(Me.Width - 19, 1, 19, Me.Height - 2)
         ' The right-hand 19-pixel strip is also clipped in. With a width of 100, it covers x 81 to
         ' 99 and y 1 to Height-2.
-        myBorderDraw.Union(myScrolBarDraw)
+        myBorderDraw.Union(myScrollBarDraw)
 
         '描画領域を設定
         g.Clip = myBorderDraw
