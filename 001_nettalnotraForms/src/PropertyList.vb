@@ -566,40 +566,40 @@ setvalueend:
             .Clip = New Region(New Rectangle(1, 1, Me.Width - 2, Me.Height - 2))
             If colViewItem Is Nothing Then Me.refreshViewItem()
 
-            Dim ic As Integer = colViewItem.Count 'item count
+            Dim intItemCount As Integer = colViewItem.Count
             Dim blnSumOverRange As Boolean = False
 
             ' The line height is the font height of "I" plus 3 px, measured again on every paint.
             Me.intLineHeight = CType(.MeasureString("I", Font).Height + 3, Integer)
-            Dim iLn As Integer = CType(Me.Height - 2, Integer) \ Me.intLineHeight 'line count
+            Dim intRowCount As Integer = (Me.Height - 2) \ Me.intLineHeight
             ' A nonzero remainder means the last row is only partly visible, and one extra row is
             ' drawn for it. For example, a height of 388 and a line height of 15 give 386 \ 15 =
             ' 25 full rows with 11 px left over, so 26 rows are drawn.
-            If CType(Me.Height - 2, Integer) Mod Me.intLineHeight Then blnSumOverRange = True 'not first line start
-            Dim rw As Integer = Me.Width - 2 'right
-            Dim iVi As Integer
+            If (Me.Height - 2) Mod Me.intLineHeight Then blnSumOverRange = True 'not first line start
+            Dim intWidth As Integer = Me.Width - 2
+            Dim intDrawCount As Integer
 
-            Dim iLi As Integer
+            Dim intLine As Integer
 
             ' The scrollbar appears only when there are more rows than full lines. Otherwise the
             ' view resets to the top.
-            If iLn < ic Then
+            If intRowCount < intItemCount Then
                 With Me.vscrollMain
                     .Visible = True
-                    rw -= .Width
+                    intWidth -= .Width
                     .Minimum = 0
                     ' With Maximum = count - 1 and LargeChange = visible rows, the largest Value
                     ' the user can reach is count - rows, which keeps the last item on the bottom
                     ' full row.
-                    .Maximum = ic - 1
-                    .LargeChange = iLn
+                    .Maximum = intItemCount - 1
+                    .LargeChange = intRowCount
                     If intViewIndex > .Maximum Then intViewIndex = .Maximum
                 End With
-                iVi = iLn
-                If blnSumOverRange = True Then iVi += 1
+                intDrawCount = intRowCount
+                If blnSumOverRange = True Then intDrawCount += 1
             Else
                 Me.vscrollMain.Visible = False
-                iVi = ic
+                intDrawCount = intItemCount
                 Me.intViewIndex = 0
             End If
 
@@ -621,62 +621,62 @@ setvalueend:
             Dim strfEllipsisPath As New StringFormat(StringFormatFlags.NoWrap)
             strfEllipsisPath.Trimming = StringTrimming.EllipsisPath
 
-            For iLi = 0 To iVi - 1
-                If iLi + Me.intViewIndex > Me.colViewItem.Count - 1 Then Exit For
+            For intLine = 0 To intDrawCount - 1
+                If intLine + Me.intViewIndex > Me.colViewItem.Count - 1 Then Exit For
                 '線付加
                 If Me.blnCategoryClass = True Then
                     ' In category mode rows start at x = 15, which leaves the 14 px glyph column
                     ' on the left. The glyph is drawn at x = 4.
-                    .DrawRectangle(penG, New Rectangle(15, 1 + iLi * Me.intLineHeight, rw - 1 - GlyphSpaceWidth, Me.intLineHeight))
+                    .DrawRectangle(penG, New Rectangle(15, 1 + intLine * Me.intLineHeight, intWidth - 1 - GlyphSpaceWidth, Me.intLineHeight))
                 Else
-                    .DrawRectangle(penG, New Rectangle(1, 1 + iLi * Me.intLineHeight, rw - 1, Me.intLineHeight))
+                    .DrawRectangle(penG, New Rectangle(1, 1 + intLine * Me.intLineHeight, intWidth - 1, Me.intLineHeight))
                 End If
 
-                Dim itm As Object = Me.colViewItem.Item(iLi + Me.intViewIndex)
+                Dim itm As Object = Me.colViewItem.Item(intLine + Me.intViewIndex)
                 If TypeOf itm Is IPropertyItem Then
                     Dim pi As IPropertyItem = CType(itm, IPropertyItem)
                     '項目名(左寄)
                     Dim rctN As RectangleF
                     If Me.blnCategoryClass Then
-                        rctN = New RectangleF(16, iLi * Me.intLineHeight + 3, Me.intNameWidth, Me.intLineHeight - 3)
+                        rctN = New RectangleF(16, intLine * Me.intLineHeight + 3, Me.intNameWidth, Me.intLineHeight - 3)
                     Else
-                        rctN = New RectangleF(2, iLi * Me.intLineHeight + 3, GlyphSpaceWidth + Me.intNameWidth, Me.intLineHeight - 3)
+                        rctN = New RectangleF(2, intLine * Me.intLineHeight + 3, GlyphSpaceWidth + Me.intNameWidth, Me.intLineHeight - 3)
                     End If
                     Dim rctBg As RectangleF
-                    If iLi + Me.intViewIndex = intSelectedIndex Then
+                    If intLine + Me.intViewIndex = intSelectedIndex Then
                         If Me.blnCategoryClass Then
-                            rctBg = New RectangleF(16, iLi * Me.intLineHeight + 2, Me.intNameWidth, Me.intLineHeight - 1)
+                            rctBg = New RectangleF(16, intLine * Me.intLineHeight + 2, Me.intNameWidth, Me.intLineHeight - 1)
                         Else
-                            rctBg = New RectangleF(2, iLi * Me.intLineHeight + 2, GlyphSpaceWidth + Me.intNameWidth, Me.intLineHeight - 1)
+                            rctBg = New RectangleF(2, intLine * Me.intLineHeight + 2, GlyphSpaceWidth + Me.intNameWidth, Me.intLineHeight - 1)
                         End If
                         .FillRectangle(New SolidBrush(SystemColors.Highlight), rctBg)
                         .DrawString(pi.Name, Me.Font, New SolidBrush(SystemColors.HighlightText), rctN, strfEllipsis)
                     Else
                         .DrawString(pi.Name, Me.Font, brsFg, rctN, strfEllipsis)
                     End If
-                    .DrawLine(penG, 2 + intNameWidth + GlyphSpaceWidth, 1 + iLi * Me.intLineHeight, 2 + intNameWidth + GlyphSpaceWidth, 1 + (iLi + 1) * Me.intLineHeight)
+                    .DrawLine(penG, 2 + intNameWidth + GlyphSpaceWidth, 1 + intLine * Me.intLineHeight, 2 + intNameWidth + GlyphSpaceWidth, 1 + (intLine + 1) * Me.intLineHeight)
                     '値(右寄)
                     Dim rct As RectangleF
                     If pi.ValueType = IPropertyItem.PropertyValueType.ColorPreviewDialog Then
                         ' The 24 px swatch sits left of the value text, at the same offset txtEdit
                         ' and picColor use in SelectItemIndex.
                         Dim colw As Integer = 24
-                        rct = New RectangleF(2 + intNameWidth + 2 + GlyphSpaceWidth + colw, iLi * Me.intLineHeight + 3, rw - intNameWidth - GlyphSpaceWidth - colw, Me.intLineHeight - 3)
-                        .FillRectangle(New SolidBrush(pi.ToColor(pi.Value)), New RectangleF(2 + intNameWidth + 2 + GlyphSpaceWidth, iLi * Me.intLineHeight + 3, colw, Me.intLineHeight - 3))
-                        .DrawRectangle(New Pen(Color.Black), New Rectangle(2 + intNameWidth + 2 + GlyphSpaceWidth, iLi * Me.intLineHeight + 3, colw - 1, Me.intLineHeight - 3 - 1))
+                        rct = New RectangleF(2 + intNameWidth + 2 + GlyphSpaceWidth + colw, intLine * Me.intLineHeight + 3, intWidth - intNameWidth - GlyphSpaceWidth - colw, Me.intLineHeight - 3)
+                        .FillRectangle(New SolidBrush(pi.ToColor(pi.Value)), New RectangleF(2 + intNameWidth + 2 + GlyphSpaceWidth, intLine * Me.intLineHeight + 3, colw, Me.intLineHeight - 3))
+                        .DrawRectangle(New Pen(Color.Black), New Rectangle(2 + intNameWidth + 2 + GlyphSpaceWidth, intLine * Me.intLineHeight + 3, colw - 1, Me.intLineHeight - 3 - 1))
                     Else
-                        rct = New RectangleF(2 + intNameWidth + 2 + GlyphSpaceWidth, iLi * Me.intLineHeight + 3, rw - intNameWidth - GlyphSpaceWidth, Me.intLineHeight - 3)
+                        rct = New RectangleF(2 + intNameWidth + 2 + GlyphSpaceWidth, intLine * Me.intLineHeight + 3, intWidth - intNameWidth - GlyphSpaceWidth, Me.intLineHeight - 3)
                     End If
                     .DrawString(pi.Value, Me.Font, brsFg, rct, strfEllipsisPath)
 
                     blnDrawD = False
                 Else
                     '項目名(中央)
-                    .FillRectangle(brsG, New Rectangle(15, 1 + iLi * Me.intLineHeight, rw - 1 - GlyphSpaceWidth, Me.intLineHeight))
+                    .FillRectangle(brsG, New Rectangle(15, 1 + intLine * Me.intLineHeight, intWidth - 1 - GlyphSpaceWidth, Me.intLineHeight))
                     ' A white line separates a title row that directly follows another title, as
                     ' happens after a collapsed category.
                     If blnDrawD = True Then
-                        .DrawLine(New Pen(Color.White), 16, 1 + iLi * Me.intLineHeight, rw - 1, 1 + iLi * Me.intLineHeight)
+                        .DrawLine(New Pen(Color.White), 16, 1 + intLine * Me.intLineHeight, intWidth - 1, 1 + intLine * Me.intLineHeight)
                     End If
                     blnDrawD = True
                     Try
@@ -689,11 +689,11 @@ setvalueend:
                         Else
                             blnOpened = Me.blnOthersClose = False
                         End If
-                        Me.myThemePaint.DrawTreeviewGlyph(e.Graphics, New Point(4, 1 + iLi * Me.intLineHeight + 2), blnOpened)
-                        Dim rct As New RectangleF(16, iLi * Me.intLineHeight + 3, rw - GlyphSpaceWidth, Me.intLineHeight - 3)
+                        Me.myThemePaint.DrawTreeviewGlyph(e.Graphics, New Point(4, 1 + intLine * Me.intLineHeight + 2), blnOpened)
+                        Dim rct As New RectangleF(16, intLine * Me.intLineHeight + 3, intWidth - GlyphSpaceWidth, Me.intLineHeight - 3)
                         .DrawString(itm.ToString(), Me.Font, brsCategoryTitle, rct, strfEllipsis)
 
-                        If iLi + intViewIndex = Me.intSelectedIndex Then
+                        If intLine + intViewIndex = Me.intSelectedIndex Then
                             Dim szi As SizeF = .MeasureString(itm.ToString(), Me.Font, rct.Size, strfEllipsis)
                             ControlPaint.DrawFocusRectangle(e.Graphics, New Rectangle(rct.X, rct.Y, szi.Width, szi.Height))
                         End If

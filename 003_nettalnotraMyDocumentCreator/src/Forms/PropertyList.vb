@@ -589,7 +589,7 @@ Public Class PropertyList
         ' 描写範囲
         ig.Clip = New Region(New Rectangle(1, 1, Width - 2, Height - 2))
 
-        Dim wi As Integer
+        Dim intDrawCount As Integer
         If colViewItem Is Nothing Then
             refreshViewItem()
         End If
@@ -629,14 +629,14 @@ Public Class PropertyList
             ' The top index is kept within the scroll range after rows are removed or collapsed.
             If intViewIndex > vscrollMain.Maximum Then intViewIndex = vscrollMain.Maximum
 
-            wi = intRowCount
+            intDrawCount = intRowCount
             If blnHasDistance Then
-                wi += 1
+                intDrawCount += 1
             End If
 
         Else
             vscrollMain.Visible = False
-            wi = intRowItemCount
+            intDrawCount = intRowItemCount
             ' When every row fits, the view always starts at the first row.
             intViewIndex = 0
         End If
@@ -656,7 +656,7 @@ Public Class PropertyList
         Dim sf2 As New Drawing.StringFormat(StringFormatFlags.NoWrap)
         sf2.Trimming = StringTrimming.EllipsisPath
 
-        For i As Integer = 0 To wi - 1
+        For i As Integer = 0 To intDrawCount - 1
             If i + intViewIndex > colViewItem.Count - 1 Then Exit For
 
             '一級分類枠
@@ -823,9 +823,9 @@ Public Class PropertyList
 
                         Case IPropertyItem.PropertyValueType.StringWithDialog
                             ' ダイアログ付テキストボックス
-                            Dim wi As Integer = 0
-                            If vscrollMain.Visible Then wi = vscrollMain.Width
-                            btnDialog.Location = New Point(Me.Width - 1 - btnDialog.Width - wi, (index - intViewIndex) * intLineHeight + 1 + 1)
+                            Dim scw As Integer = 0
+                            If vscrollMain.Visible Then scw = vscrollMain.Width
+                            btnDialog.Location = New Point(Me.Width - 1 - btnDialog.Width - scw, (index - intViewIndex) * intLineHeight + 1 + 1)
                             btnDialog.Visible = True
 
                             txtEdit.Location = New Point(GlyphSpaceWidth + intNameWidth + 2 + 4, (index - intViewIndex) * intLineHeight + 1 + 2)
@@ -859,9 +859,9 @@ Public Class PropertyList
                             myAutoComp.Apply(True)
                             blnAutoComp = True
 
-                            Dim wi As Integer = 0
-                            If vscrollMain.Visible Then wi = vscrollMain.Width
-                            pnlDropDown.Location = New Point(Me.Width - 1 - pnlDropDown.Width - wi, (index - intViewIndex) * intLineHeight + 1 + 1)
+                            Dim scw As Integer = 0
+                            If vscrollMain.Visible Then scw = vscrollMain.Width
+                            pnlDropDown.Location = New Point(Me.Width - 1 - pnlDropDown.Width - scw, (index - intViewIndex) * intLineHeight + 1 + 1)
                             pnlDropDown.Visible = True
 
                             txtEdit.Location = New Point(GlyphSpaceWidth + intNameWidth + 2 + 4, (index - intViewIndex) * intLineHeight + 1 + 2)
@@ -872,9 +872,9 @@ Public Class PropertyList
                             txtEdit.Focus()
 
                         Case IPropertyItem.PropertyValueType.ColorPreviewDialog
-                            Dim wi As Integer = 0
-                            If vscrollMain.Visible Then wi = vscrollMain.Width
-                            btnDialog.Location = New Point(Me.Width - 1 - btnDialog.Width - wi, (index - intViewIndex) * intLineHeight + 1 + 1)
+                            Dim scw As Integer = 0
+                            If vscrollMain.Visible Then scw = vscrollMain.Width
+                            btnDialog.Location = New Point(Me.Width - 1 - btnDialog.Width - scw, (index - intViewIndex) * intLineHeight + 1 + 1)
                             btnDialog.Visible = True
 
                             If blnColorNameAutoComplete Then
