@@ -16,12 +16,6 @@ Public Class LocalMachineApplicationSection
     ''' </summary>
     Protected Overrides Sub refreshRegistryKey()
         Dim keyBase As RegistryKey = Registry.LocalMachine
-        ' 前のセクションのキーと、途中の階層のキーは閉じる
-        If myRegistryKey IsNot Nothing Then myRegistryKey.Close()
-        Using keySoftware As RegistryKey = keyBase.CreateSubKey("Software"), _
-              keyCompany As RegistryKey = keySoftware.CreateSubKey(strCompany), _
-              keyProduct As RegistryKey = keyCompany.CreateSubKey(strProduct)
-            myRegistryKey = keyProduct.CreateSubKey(strSection)
-        End Using
+        openSectionKey(keyBase)
     End Sub
 End Class

@@ -66,6 +66,19 @@ Public MustInherit Class RegistryApplicationSectionBase
   End Sub
 
   Protected MustOverride Sub refreshRegistryKey()
+
+  ''' <summary>
+  ''' keyBase\Software\company\product\section を開いて（なければ作って）myRegistryKey にする。
+  ''' 前のセクションのキーと、途中の階層のキーは閉じる。
+  ''' </summary>
+  Protected Sub openSectionKey(ByVal keyBase As RegistryKey)
+    If myRegistryKey IsNot Nothing Then myRegistryKey.Close()
+    Using keySoftware As RegistryKey = keyBase.CreateSubKey("Software"), _
+          keyCompany As RegistryKey = keySoftware.CreateSubKey(strCompany), _
+          keyProduct As RegistryKey = keyCompany.CreateSubKey(strProduct)
+      myRegistryKey = keyProduct.CreateSubKey(strSection)
+    End Using
+  End Sub
 End Class
 
 ' マイコンピュータ以下のに保存する
@@ -83,13 +96,7 @@ Public Class CurrentUserApplicationSection
   ''' </summary>
   Protected Overrides Sub refreshRegistryKey()
     Dim regKey As RegistryKey = Registry.CurrentUser
-    ' 前のセクションのキーと、途中の階層のキーは閉じる
-    If myRegistryKey IsNot Nothing Then myRegistryKey.Close()
-    Using regSoftware As RegistryKey = regKey.CreateSubKey("Software"), _
-          regCompany As RegistryKey = regSoftware.CreateSubKey(strCompany), _
-          regProduct As RegistryKey = regCompany.CreateSubKey(strProduct)
-      myRegistryKey = regProduct.CreateSubKey(strSection)
-    End Using
+    openSectionKey(regKey)
   End Sub
 
 End Class

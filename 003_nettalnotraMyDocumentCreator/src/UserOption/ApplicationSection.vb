@@ -147,6 +147,19 @@ Public MustInherit Class RegistryApplicationSectionBase : Implements IApplicatio
 	Protected MustOverride Sub refreshRegistryKey()
 
 	''' <summary>
+	''' regKey\Software\製作者\製品名\セクション を開いて（なければ作って）myRegistryKey に格納します。
+	''' 前のセクションのキーと、途中の階層のキーは閉じます。
+	''' </summary>
+	Protected Sub openSectionKey(ByVal regKey As RegistryKey)
+		If myRegistryKey IsNot Nothing Then myRegistryKey.Close()
+		Using regSoftware As RegistryKey = regKey.CreateSubKey("Software"), _
+			  regCompany As RegistryKey = regSoftware.CreateSubKey(Me.strCompany), _
+			  regProduct As RegistryKey = regCompany.CreateSubKey(Me.strProduct)
+			myRegistryKey = regProduct.CreateSubKey(Me.strSection)
+		End Using
+	End Sub
+
+	''' <summary>
 	''' 引数で指定された値をそれぞれの初期値とする新しいインスタンスを初期化します。
 	''' </summary>
 	''' <param name="company">アプリケーションが属する製作者を表す文字列です。</param>
@@ -258,13 +271,7 @@ Public Class CurrentUserApplicationSection : Inherits RegistryApplicationSection
 
 		' CreateSubKey opens each level if it exists and creates it otherwise. With write access,
 		' the path Software\company\product\section always exists after this runs.
-		' 前のセクションのキーと、途中の階層のキーは閉じる
-		If myRegistryKey IsNot Nothing Then myRegistryKey.Close()
-		Using regSoftware As RegistryKey = regKey.CreateSubKey("Software"), _
-			  regCompany As RegistryKey = regSoftware.CreateSubKey(Me.strCompany), _
-			  regProduct As RegistryKey = regCompany.CreateSubKey(Me.strProduct)
-			myRegistryKey = regProduct.CreateSubKey(Me.strSection)
-		End Using
+		Me.openSectionKey(regKey)
 
 	End Sub
 
@@ -304,13 +311,7 @@ Public Class LocalMachineApplicationSection : Inherits RegistryApplicationSectio
 		' Under the local machine hive, opening or creating these keys for writing usually needs
 		' administrative rights. Without them CreateSubKey throws, and the constructor fails with
 		' it.
-		' 前のセクションのキーと、途中の階層のキーは閉じる
-		If myRegistryKey IsNot Nothing Then myRegistryKey.Close()
-		Using regSoftware As RegistryKey = regKey.CreateSubKey("Software"), _
-			  regCompany As RegistryKey = regSoftware.CreateSubKey(Me.strCompany), _
-			  regProduct As RegistryKey = regCompany.CreateSubKey(Me.strProduct)
-			myRegistryKey = regProduct.CreateSubKey(Me.strSection)
-		End Using
+		Me.openSectionKey(regKey)
 
 	End Sub
 
